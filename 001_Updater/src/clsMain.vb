@@ -1,0 +1,554 @@
+Imports System.ComponentModel
+Imports System.IO
+Imports System.Net
+Imports System.Security.Cryptography
+''' <summary>
+''' Wraps one updater run: the constructor parses the action, shows progress and starts the
+''' background worker over the queued items.
+''' </summary>
+Public Class clsMain
+
+    Private mAppName As String
+    Private mAppVersion As String
+    Private mUPDAction As String
+
+    Private Exc As String
+    Private PROG As New Updater.frmProgress
+    Private UPD As New Updater.UPD.kaneupd
+    Private tblApp As DataTable = Nothing
+    Private tblRes As DataTable = Nothing
+    Private WithEvents BGWUpdates As New BackgroundWorker
+    Private Items As New Collection
+
+    Public Shared Sub Main(ByVal Args As String())
+        Dim appName As String, appVersion As String, Action As String
+        Dim IsAppRunning As Boolean = False
+        Arguments = Args
+        '//   'Ensures that only one instance of the updater can be run
+        Dim mtxGate As New System.Threading.Mutex(True, "KanesUpdater", IsAppRunning)
+        Try
+            If IsAppRunning = True Then
+                System.Windows.Forms.Application.EnableVisualStyles()
+                System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(False)
+                '/////If no args are present, do not permit operation
+                If Args.Length = 0 Or Args.Length < 3 Then
+                    MsgBox("You must start the Sydeza updater from the application you wish to update.", MsgBoxStyle.Information, "Updating")
+                    Application.Exit()
+                    Exit Sub
+                End If
+                ' Replace strips the prefix wherever it occurs, so a missing prefix still leaves
+                ' the raw value.
+                appName = Arguments(0).Replace("App:", "")
+                appVersion = Arguments(1).Replace("Ver:", "")
+                Action = Arguments(2).Replace("Act:", "")
+                Dim clsF As New clsMain(appName, appVersion, Action)
+                ' Blocks until Application.Exit is called, keeping the mutex held for the whole
+                ' run.
+                Application.Run(fDummy)
+                mtxGate.ReleaseMutex()
+            End If
+        Finally
+            DirectCast(mtxGate, IDisposable).Dispose()
+        End Try
+    End Sub
+
+    Public Sub New(ByVal AppName As String, ByVal AppVersion As String, ByVal UPDAction As String)
+        mAppName = AppName
+        mAppVersion = AppVersion
+        mUPDAction = UPDAction
+
+        UPD.Url = clsTools.ServiceURL
+        BGWUpdates.WorkerReportsProgress = True
+        BGWUpdates.WorkerSupportsCancellation = True
+
+        ' Runs on the UI thread before the worker starts, because the worker loops over the Items
+        ' that ShowUpdates fills here.
+        ParseArguments()
+        PROG.IsUpdating = True
+        PROG.TopMost = True
+        PROG.SetPercent(0)
+        PROG.StartPosition = FormStartPosition.CenterScreen
+
+        PROG.Show()
+        BGWUpdates.RunWorkerAsync()
+    End Sub
+
+    '// Gets web data and updates when determined application is out of date.
+    Private Sub ParseArguments()
+        ' One temp file name serves every download in this run; each file is moved away before the
+        ' next FileMode.Create overwrites it.
+        Dim Timer As String = clsTools.GetTimeStamp()
+        Dim Buffer As Byte()
+        Dim responceLength, DS As Long, DIF As Integer, countGet As Integer
+        Dim Check As String = "", actual As String
+        Dim startTime As Long = DateTime.Now.ToFileTime
+        Dim File As IO.FileStream
+        Dim tblr As DataRow = Nothing
+        Dim ds1 As DataSet = Nothing
+
+        Exc = ""
+        Try
+
+            If mUPDAction = "DownloadProVersion" Then
+                If UPD.IsServiceReady Then
+                    Dim ProURL As String = ""
+                    ' The update files sit beside the service endpoint: everything up to the last
+                    ' slash of the service URL, plus "/updates/<app>/Pro/<app>.exe".
+                    ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/Pro/" & mAppName & ".exe"
+                    Dim webReq As HttpWebRequest = WebRequest.Create(ProURL)
+                    Dim webResp As HttpWebResponse = webReq.GetResponse()
+
+                    Check = UPD.GetFileHash(mAppName, "Pro/" & mAppName & ".exe", True, "")
+
+                    responceLength = webResp.ContentLength
+                    Dim fileStrm As New IO.FileStream(Timer, IO.FileMode.Create)
+
+                    DIF = 0
+                    ' Reads 4096-byte chunks until Read returns 0; a chunk may be shorter, so only
+                    ' countGet bytes are written.
+                    Do
+                        Buffer = New [Byte](4095) {}
+
+                        countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                        DS += countGet
+                        Dim currentValue As Int16 = DS * 100 / responceLength
+                        If countGet = 0 Then
+                            Exit Do
+                        End If
+
+                        fileStrm.Write(Buffer, 0, countGet)
+                    Loop
+                    webResp.GetResponseStream().Close()
+
+                    fileStrm.Close()
+                    System.Threading.Thread.Sleep(1000)
+
+                    Dim objSHA256 As New SHA256Managed
+                    Dim ByteValue() As Byte
+
+                    File = IO.File.OpenRead(Timer)
+                    ByteValue = objSHA256.ComputeHash(File)
+                    ' BitConverter yields uppercase hex with dashes; after stripping them the
+                    ' 64-character string must match the service hash exactly, as Equals is
+                    ' case-sensitive.
+                    actual = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
+                    File.Close()
+                    If Check.Equals(actual) = False Then
+                        ' The temp file is deleted before throwing, so a bad download never
+                        ' replaces the installed file.
+                        IO.File.Delete(Timer)
+                        Throw New Exception("File is corrupt.")
+                    End If
+
+                    ' A running executable cannot be deleted, so the app is stopped first and
+                    ' given a second to release its file.
+                    FindAndStopProcess()
+                    System.Threading.Thread.Sleep(1000)
+
+                    If IO.File.Exists(mAppName & ".exe") Then IO.File.Delete(mAppName & ".exe")
+                    IO.File.Move(Timer, mAppName & ".exe")
+
+                    startTime = DateTime.Now.ToFileTime
+
+                    If IO.File.Exists(mAppName & " Resources\downloads.xsd") Then
+                        ds1 = New DataSet
+                        ds1.ReadXml(mAppName & " Resources\downloads.xsd", XmlReadMode.ReadSchema)
+                        tblRes = ds1.Tables("tblRes")
+
+                        For Each tblr In tblRes.Rows
+                            startTime += 1
+                            ProURL = ""
+                            ' Reloads name and version from the arguments stored by Main before
+                            ' building each resource URL.
+                            mAppName = Arguments(0).Replace("App:", "")
+                            mAppVersion = Arguments(1).Replace("Ver:", "")
+                            ' Resolved before downloading, so a rejected name throws before
+                            ' anything is fetched or written.
+                            Dim resPath As String = ResourcePath(CStr(tblr("ResFile")))
+                            ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & tblr("ResFile")
+
+                            webReq = WebRequest.Create(ProURL)
+                            webResp = webReq.GetResponse()
+
+                            Check = UPD.GetFileHash(mAppName, tblr("ResFile"), False, mAppVersion)
+
+                            responceLength = webResp.ContentLength
+                            fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
+
+                            DS = 0
+                            DIF = 0
+                            Do
+                                Buffer = New [Byte](4095) {}
+
+                                countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                                DS += countGet
+                                Dim currentValue As Int16 = DS * 100 / responceLength
+                                If countGet = 0 Then
+                                    Exit Do
+                                End If
+
+                                fileStrm.Write(Buffer, 0, countGet)
+                            Loop
+                            webResp.GetResponseStream().Close()
+
+                            fileStrm.Close()
+                            System.Threading.Thread.Sleep(1000)
+
+                            objSHA256 = New SHA256Managed
+                            File = IO.File.OpenRead(Timer)
+                            ByteValue = objSHA256.ComputeHash(File)
+                            actual = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
+                            File.Close()
+                            If Check.Equals(actual) = False Then
+                                IO.File.Delete(Timer)
+                                Throw New Exception("File is corrupt.")
+                            End If
+                            System.Threading.Thread.Sleep(1000)
+
+                            If IO.File.Exists(resPath) Then IO.File.Delete(resPath)
+                            IO.File.Move(Timer, resPath)
+
+                        Next
+                        ' Reached only if every row succeeded; an exception leaves downloads.xsd
+                        ' in place.
+                        IO.File.Delete(mAppName & " Resources\downloads.xsd")
+                    End If
+                Else
+                    Throw New System.Exception("Web service is not available.")
+                End If
+            ElseIf mUPDAction = "ShowAndDownloadUpdates" Then
+                ShowUpdates()
+            End If
+        Catch ex As Exception
+            Exc = ex.Message
+        End Try
+
+        ' Any failure above ends the updater; a successful Pro download also exits since nothing
+        ' else is queued.
+        If Exc.Length > 0 Then
+            MsgBox("The updater has caused an error and will be closed.", MsgBoxStyle.Critical, "Error")
+            Application.Exit()
+        ElseIf mUPDAction = "DownloadProVersion" Then
+            Application.Exit()
+        End If
+
+    End Sub
+
+    Private Function IsAppFilePresent() As Boolean
+        If File.Exists(mAppName & ".exe") Then
+            Return True
+        End If
+        Return False
+    End Function
+
+    ''' <summary>
+    ''' Maps a resource name into the "&lt;app&gt; Resources" folder and rejects any result outside
+    ''' it. Example: base "C:\P\Foo Resources\" with "..\a.dll" resolves to "C:\P\a.dll", fails the
+    ''' prefix test and throws.
+    ''' </summary>
+    Private Function ResourcePath(ByVal ResFile As String) As String
+        Dim baseDir As String = IO.Path.GetFullPath(mAppName & " Resources")
+        ' The trailing separator stops a sibling folder such as "Foo ResourcesX" from passing the
+        ' prefix test.
+        If Not baseDir.EndsWith(IO.Path.DirectorySeparatorChar.ToString()) Then baseDir &= IO.Path.DirectorySeparatorChar
+        Dim target As String = IO.Path.GetFullPath(IO.Path.Combine(baseDir, ResFile))
+        If Not target.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) Then
+            Throw New Exception("Invalid resource file name.")
+        End If
+        Return target
+    End Function
+
+    '// Stops the primary app from running to replace its executable file.
+    Private Sub FindAndStopProcess()
+        Dim searchAppName As String, appInstancePath As String, appToSearchFor As String
+        Dim oProc As Process, itm As Object
+
+        clsTools.ErrMSG = ""
+        Try
+            'First pause for aplitle bit in case the program was just closed....
+            System.Threading.Thread.Sleep(1000)
+
+            '// In order to prevent attempts to update all the apps on the system same name,
+            '// We will determine that the app is in the current path directory.
+            '// Also, if the application is not present, cancel the search for it.
+            searchAppName = ""
+            appToSearchFor = Application.StartupPath
+            appInstancePath = ""
+            ' Nothing is stopped when the app's exe is absent from the current directory.
+            If IsAppFilePresent() Then
+                'Go through each running process and see if it's the app
+                For Each oProc In Process.GetProcesses()
+                    searchAppName = oProc.ProcessName & ".exe"
+                    ' Process names carry no extension, so ".exe" is appended before the
+                    ' case-insensitive comparison.
+                    If LCase(searchAppName).Equals(LCase(mAppName & ".exe")) Then
+                        'Close the application from running
+                        For Each itm In GetObject("winmgmts:").ExecQuery("Select * from Win32_Process where Name='" & searchAppName.Replace("\", "\\").Replace("'", "\'") & "'")
+                            appInstancePath = IO.Path.GetDirectoryName(itm.executablepath)
+                            ' Only the instance started from the updater's own folder is killed;
+                            ' copies elsewhere keep running.
+                            If LCase(appInstancePath).Equals(LCase(appToSearchFor)) Then
+                                oProc.Kill()
+                                Exit For
+                            End If
+                        Next
+                    End If
+                Next
+            End If
+
+        Catch ex As Exception
+            ' Errors are recorded rather than thrown, so the replacement still proceeds and may
+            ' fail on a locked file.
+            clsTools.ErrMSG = ex.Message
+        End Try
+
+    End Sub
+
+    Private Delegate Sub DoUpdateProgress(ByVal Percent As Integer)
+
+    Private Sub UpdateProgress(ByVal Percent As Integer)
+        If Not PROG Is Nothing Then
+            ' Called from the worker thread; Invoke re-enters on the UI thread and blocks until
+            ' the form is updated.
+            If PROG.InvokeRequired Then
+                Dim x As New DoUpdateProgress(AddressOf UpdateProgress)
+                PROG.Invoke(x, New Object() {Percent})
+            Else
+                PROG.SetPercent(Percent)
+            End If
+        End If
+    End Sub
+
+    '//Determine if the resources need updating or the application needs updating.
+    Private Sub ShowUpdates()
+        Dim tbla As DataRow = Nothing
+        Dim ds1 As DataSet = Nothing
+        Dim fi As IO.FileInfo = Nothing
+        Dim itm As clsItem = Nothing
+        Dim iFor As Long = 0
+        Dim fModTime As Long = 0
+        Exc = ""
+        Try
+            ' Keys start at the current file time and grow by one per row, even skipped ones, so
+            ' Collection keys stay unique; a repeated key would throw.
+            iFor = DateTime.Now.ToFileTime
+            If File.Exists(mAppName & " Resources\downloads.xsd") Then
+                Items.Clear()
+                ds1 = New DataSet
+                ds1.ReadXml(mAppName & " Resources\downloads.xsd", XmlReadMode.ReadSchema)
+                tblApp = ds1.Tables("tblApp")
+                tblRes = ds1.Tables("tblRes")
+
+                '1.Parse App Data
+                For Each tbla In tblApp.Rows
+                    iFor += 1
+                    itm = New clsItem(True, tbla("Info"), tbla("Description"), mAppName, tbla("FileSize"))
+                    itm.Version = tbla("Version")
+                    itm.Tag = CStr(iFor)
+                    Items.Add(itm, itm.Tag)
+                Next
+
+                '2.Parse Resource Data
+                For Each tbla In tblRes.Rows
+                    iFor += 1
+                    If IO.File.Exists(mAppName & " Resources" & "\" & tbla("ResFile")) Then
+                        fi = New IO.FileInfo(mAppName & " Resources" & "\" & tbla("ResFile"))
+                        fModTime = fi.LastWriteTime.ToFileTime
+                        ' Both values are FILETIME ticks of 100 ns; a resource is queued only when
+                        ' the server copy is newer than the local write time, or when the file is
+                        ' missing.
+                        If CLng(tbla("ModDate")) > fModTime Then
+                            itm = New clsItem(False, tbla("Info"), tbla("Description"), tbla("ResFile"), tbla("FileSize"))
+                            itm.ModDate = DateTime.FromFileTime(tbla("ModDate"))
+                            itm.Tag = CStr(iFor)
+                            Items.Add(itm, itm.Tag)
+                        End If
+                    Else
+                        itm = New clsItem(False, tbla("Info"), tbla("Description"), tbla("ResFile"), tbla("FileSize"))
+                        itm.ModDate = DateTime.FromFileTime(tbla("ModDate"))
+                        itm.Tag = CStr(iFor)
+                        Items.Add(itm, itm.Tag)
+                    End If
+                Next
+                ' Deleted after parsing so a later run needs a fresh list from the application.
+                IO.File.Delete(mAppName & " Resources\downloads.xsd")
+            End If
+        Catch ex As Exception
+            Exc = ex.Message
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' Rounds to the nearest whole percent and clamps to 0..100. Example: 2 of 3 gives 66.67, so
+    ''' 67; 1 of 8 gives 12.5, which Convert rounds to even, 12. Total is never 0 here because it is
+    ''' only called inside the item loop.
+    ''' </summary>
+    Private Function GetPercent(ByVal Current As Integer, ByVal Total As Integer) As Integer
+        Dim ret As Integer = 0
+        Dim dec1 As Decimal = 100D * Current / Total
+        ret = Convert.ToInt32(dec1)
+        If ret > 100 Then ret = 100
+        If ret < 0 Then ret = 0
+        Return ret
+    End Function
+
+    ''' <summary>
+    ''' Errors go to clsTools.ErrMSG rather than the event args; RunWorkerCompleted reads that
+    ''' field.
+    ''' </summary>
+    Private Sub BGWUpdates_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BGWUpdates.DoWork
+        Dim Timer As String = clsTools.GetTimeStamp()
+        Dim Check As String = ""
+        Dim percent As Integer = 0, done As Integer = 0
+        Dim Buffer As Byte()
+        clsTools.ErrMSG = ""
+        Dim itm As clsItem
+        Try
+            If UPD.IsServiceReady Then
+                For Each itm In Items
+                    done += 1
+                    '/////////////////////////////////////////////////////////////////////
+                    '// Update languagem, iconsm and other files that do not require
+                    '// the current application to be closed during the process.
+                    '/////////////////////////////////////////////////////////////////////
+
+                    If itm.IsApp Then
+                        Dim ProURL As String, webReq As HttpWebRequest, webResp As HttpWebResponse
+                        Dim actual1 As String, objSHA256 As SHA256Managed, ByteValue() As Byte
+                        Dim File As IO.FileStream, responceLength, DS As Long, DIF, countGet As Integer
+                        Dim fileStrm As IO.FileStream
+                        ProURL = ""
+                        ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & mAppName & ".exe"
+                        webReq = WebRequest.Create(ProURL)
+                        webResp = webReq.GetResponse()
+
+                        ' For the app, the hash is requested with the version inside the file path
+                        ' and an empty version argument.
+                        Check = UPD.GetFileHash(mAppName, mAppVersion & "/" & mAppName & ".exe", True, "")
+
+                        responceLength = webResp.ContentLength
+
+                        fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
+
+                        DIF = 0
+                        Do
+                            Buffer = New [Byte](4095) {}
+
+                            countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                            DS += countGet
+                            Dim currentValue As Int16 = DS * 100 / responceLength
+                            If countGet = 0 Then
+                                Exit Do
+                            End If
+
+                            fileStrm.Write(Buffer, 0, countGet)
+                        Loop
+                        webResp.GetResponseStream().Close()
+
+                        fileStrm.Close()
+                        System.Threading.Thread.Sleep(1000)
+
+                        objSHA256 = New SHA256Managed
+                        File = IO.File.OpenRead(Timer)
+                        ByteValue = objSHA256.ComputeHash(File)
+                        actual1 = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
+                        File.Close()
+                        If Check.Equals(actual1) = False Then
+                            IO.File.Delete(Timer)
+                            Throw New Exception("File is corrupt.")
+                        End If
+
+                        FindAndStopProcess()
+                        System.Threading.Thread.Sleep(1000)
+
+                        If IO.File.Exists(mAppName & ".exe") Then IO.File.Delete(mAppName & ".exe")
+                        IO.File.Move(Timer, mAppName & ".exe")
+
+                        ' Progress advances once per finished item, not per byte.
+                        percent = GetPercent(done, Items.Count)
+                        UpdateProgress(percent)
+                    Else
+                        Dim webReq As HttpWebRequest, webResp As HttpWebResponse
+                        Dim DS As Long, DIF As Integer, countGet As Integer
+                        Dim ProURL As String, objSHA256 As SHA256Managed
+                        Dim ByteValue() As Byte, ActualCheck As String
+                        Dim responceLength As Long, fileStrm As IO.FileStream
+                        Dim File As IO.FileStream
+                        ProURL = ""
+
+                        mAppName = Arguments(0).Replace("App:", "")
+                        mAppVersion = Arguments(1).Replace("Ver:", "")
+                        Dim resPath As String = ResourcePath(itm.Text)
+                        ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & itm.Text
+
+                        webReq = WebRequest.Create(ProURL)
+                        webResp = webReq.GetResponse()
+
+                        Check = UPD.GetFileHash(mAppName, itm.Text, False, mAppVersion)
+
+                        responceLength = webResp.ContentLength
+
+                        fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
+
+                        DIF = 0
+                        Do
+                            Buffer = New [Byte](4095) {}
+
+                            countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                            DS += countGet
+                            Dim currentValue As Int16 = DS * 100 / responceLength
+                            If countGet = 0 Then
+                                Exit Do
+                            End If
+
+                            fileStrm.Write(Buffer, 0, countGet)
+                        Loop
+                        webResp.GetResponseStream().Close()
+
+                        fileStrm.Close()
+                        System.Threading.Thread.Sleep(1000)
+
+                        objSHA256 = New SHA256Managed
+                        File = IO.File.OpenRead(Timer)
+                        ByteValue = objSHA256.ComputeHash(File)
+                        ActualCheck = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
+                        File.Close()
+                        If Check.Equals(ActualCheck) = False Then
+                            IO.File.Delete(Timer)
+                            Throw New Exception("File is corrupt.")
+                        End If
+                        System.Threading.Thread.Sleep(1000)
+
+                        If IO.File.Exists(resPath) Then IO.File.Delete(resPath)
+                        IO.File.Move(Timer, resPath)
+
+                        percent = GetPercent(done, Items.Count)
+                        UpdateProgress(percent)
+                    End If
+                    ' A short pause between items lets the progress bar show each step.
+                    System.Threading.Thread.Sleep(500)
+                Next
+                PROG.IsUpdating = False
+            Else
+                Throw New System.Exception("The web service is not available.")
+            End If
+        Catch ex As Exception
+            clsTools.ErrMSG = ex.Message
+        End Try
+    End Sub
+
+    Private Sub BGWUpdates_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BGWUpdates.RunWorkerCompleted
+        If clsTools.ErrMSG.Length = 0 Then
+            MsgBox("Updates successfully completed.", MsgBoxStyle.Information, "Success")
+            ' Restarts the updated app from the current directory when its executable is present.
+            If IO.File.Exists(mAppName & ".exe") Then
+                Process.Start(mAppName & ".exe")
+            End If
+            System.Windows.Forms.Application.Exit()
+        Else
+            MsgBox("The updater has caused an error and will be closed." & vbCrLf & clsTools.ErrMSG, MsgBoxStyle.Exclamation, "Error")
+            Application.Exit()
+        End If
+    End Sub
+
+End Class
