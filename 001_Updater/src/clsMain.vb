@@ -42,6 +42,7 @@ Public Class clsMain
                 appVersion = Arguments(1).Replace("Ver:", "")
                 Action = Arguments(2).Replace("Act:", "")
                 Dim clsF As New clsMain(appName, appVersion, Action)
+                fDummy = New frmDummy
                 ' Blocks until Application.Exit is called, keeping the mutex held for the whole
                 ' run.
                 Application.Run(fDummy)
@@ -150,9 +151,9 @@ Public Class clsMain
 
                     startTime = DateTime.Now.ToFileTime
 
-                    If IO.File.Exists(mAppName & " Resources\downloads.xsd") Then
+                    If IO.File.Exists(IO.Path.Combine(mAppName & " Resources", "downloads.xsd")) Then
                         ds1 = New DataSet
-                        ds1.ReadXml(mAppName & " Resources\downloads.xsd", XmlReadMode.ReadSchema)
+                        ds1.ReadXml(IO.Path.Combine(mAppName & " Resources", "downloads.xsd"), XmlReadMode.ReadSchema)
                         tblRes = ds1.Tables("tblRes")
 
                         For Each tblr In tblRes.Rows
@@ -211,7 +212,7 @@ Public Class clsMain
                         Next
                         ' Reached only if every row succeeded; an exception leaves downloads.xsd
                         ' in place.
-                        IO.File.Delete(mAppName & " Resources\downloads.xsd")
+                        IO.File.Delete(IO.Path.Combine(mAppName & " Resources", "downloads.xsd"))
                     End If
                 Else
                     Throw New System.Exception("Web service is not available.")
@@ -332,10 +333,10 @@ Public Class clsMain
             ' Keys start at the current file time and grow by one per row, even skipped ones, so
             ' Collection keys stay unique; a repeated key would throw.
             iFor = DateTime.Now.ToFileTime
-            If File.Exists(mAppName & " Resources\downloads.xsd") Then
+            If File.Exists(IO.Path.Combine(mAppName & " Resources", "downloads.xsd")) Then
                 Items.Clear()
                 ds1 = New DataSet
-                ds1.ReadXml(mAppName & " Resources\downloads.xsd", XmlReadMode.ReadSchema)
+                ds1.ReadXml(IO.Path.Combine(mAppName & " Resources", "downloads.xsd"), XmlReadMode.ReadSchema)
                 tblApp = ds1.Tables("tblApp")
                 tblRes = ds1.Tables("tblRes")
 
@@ -351,8 +352,8 @@ Public Class clsMain
                 '2.Parse Resource Data
                 For Each tbla In tblRes.Rows
                     iFor += 1
-                    If IO.File.Exists(mAppName & " Resources" & "\" & tbla("ResFile")) Then
-                        fi = New IO.FileInfo(mAppName & " Resources" & "\" & tbla("ResFile"))
+                    If IO.File.Exists(IO.Path.Combine(mAppName & " Resources", tbla("ResFile"))) Then
+                        fi = New IO.FileInfo(IO.Path.Combine(mAppName & " Resources", tbla("ResFile")))
                         fModTime = fi.LastWriteTime.ToFileTime
                         ' Both values are FILETIME ticks of 100 ns; a resource is queued only when
                         ' the server copy is newer than the local write time, or when the file is
@@ -371,7 +372,7 @@ Public Class clsMain
                     End If
                 Next
                 ' Deleted after parsing so a later run needs a fresh list from the application.
-                IO.File.Delete(mAppName & " Resources\downloads.xsd")
+                IO.File.Delete(IO.Path.Combine(mAppName & " Resources", "downloads.xsd"))
             End If
         Catch ex As Exception
             Exc = ex.Message
@@ -430,6 +431,7 @@ Public Class clsMain
 
                         fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
 
+                        DS = 0
                         DIF = 0
                         Do
                             Buffer = New [Byte](4095) {}
@@ -490,6 +492,7 @@ Public Class clsMain
 
                         fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
 
+                        DS = 0
                         DIF = 0
                         Do
                             Buffer = New [Byte](4095) {}

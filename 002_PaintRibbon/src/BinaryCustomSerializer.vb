@@ -86,7 +86,7 @@ Public Class BinaryCustomSerializer
             End If
 
             ' Stride is bytes per row: 4 per pixel, so 800 wide gives 3200.
-            pngDecoder.Frames(0).CopyPixels(data, width * 4, 0)
+            Call New SWMI.FormatConvertedBitmap(pngDecoder.Frames(0), System.Windows.Media.PixelFormats.Pbgra32, Nothing, 0).CopyPixels(data, width * 4, 0)
 
             imageStream.Close()
 

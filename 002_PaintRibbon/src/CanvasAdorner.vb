@@ -19,6 +19,7 @@ Public Class CanvasAdorner
     Dim mSelection As Rectangle
     Dim mVisualChildren As VisualCollection
     Dim mCroppedSize As Size
+    Dim mStartSize As Size
 
     Public Property CroppedSize As Size
         Get
@@ -35,7 +36,34 @@ Public Class CanvasAdorner
 
 
     Private Sub HandleDragCompleted(ByVal sender As Object, ByVal e As DragCompletedEventArgs)
+        mSelection.Visibility = Visibility.Hidden
         RaiseEvent DragCompleted(Me, EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' The preview starts at the canvas's size.
+    ''' </summary>
+    Private Sub HandleDragStarted(ByVal sender As Object, ByVal e As DragStartedEventArgs)
+        mStartSize = Me.AdornedElement.RenderSize
+        SetPreview(mStartSize)
+        mSelection.Visibility = Visibility.Visible
+    End Sub
+
+    ''' <summary>
+    ''' The thumbs stay put while dragging, so each change counts from where the drag began. The
+    ''' right thumb sets the width only, the bottom one the height only; sizes are whole pixels,
+    ''' at least 1.
+    ''' </summary>
+    Private Sub HandleDragDelta(ByVal sender As Object, ByVal e As DragDeltaEventArgs)
+        Dim width As Double = If(sender Is mBottomThumb, mStartSize.Width, Math.Max(1, Math.Round(mStartSize.Width + e.HorizontalChange)))
+        Dim height As Double = If(sender Is mRightThumb, mStartSize.Height, Math.Max(1, Math.Round(mStartSize.Height + e.VerticalChange)))
+        SetPreview(New Size(width, height))
+    End Sub
+
+    Private Sub SetPreview(ByVal size As Size)
+        CroppedSize = size
+        mSelection.Width = size.Width
+        mSelection.Height = size.Height
     End Sub
 
     ' Layout the corner thumb when the object is arranged.
@@ -67,6 +95,7 @@ Public Class CanvasAdorner
         mRightThumb.Arrange(adornerRect)
         mBottomThumb.Arrange(bottomRect)
         mBottomRightThumb.Arrange(bottomRightRect)
+        mSelection.Arrange(New Rect(mCroppedSize))
 
         ' Return the final size.
         Return finalSize
@@ -136,6 +165,24 @@ Public Class CanvasAdorner
     Protected Overrides Function GetVisualChild(ByVal index As Integer) As System.Windows.Media.Visual
         Return mVisualChildren(index)
     End Function
+
+    ''' <summary>
+    ''' The preview is built hidden and first, so the thumbs are drawn over it.
+    ''' </summary>
+    Public Sub New(ByVal adornedElement As UIElement)
+        MyBase.New(adornedElement)
+        mVisualChildren = New VisualCollection(Me)
+        BuildSelection()
+        mSelection.Visibility = Visibility.Hidden
+        BuildAdornerCorner(mRightThumb, Cursors.SizeWE)
+        BuildAdornerCorner(mBottomThumb, Cursors.SizeNS)
+        BuildAdornerCorner(mBottomRightThumb, Cursors.SizeNWSE)
+        For Each thumb As Thumb In New Thumb() {mRightThumb, mBottomThumb, mBottomRightThumb}
+            AddHandler thumb.DragStarted, AddressOf HandleDragStarted
+            AddHandler thumb.DragDelta, AddressOf HandleDragDelta
+            AddHandler thumb.DragCompleted, AddressOf HandleDragCompleted
+        Next
+    End Sub
 
     Public Overrides Function GetDesiredTransform(ByVal transform As GeneralTransform) As GeneralTransform
         ' The transform must be a MatrixTransform or DirectCast throws. Only the horizontal scale

@@ -3,7 +3,7 @@ Imports Microsoft.Win32, System.IO, System.Reflection
 ''' Shared settings and helpers for updates and storage locations.
 ''' </summary>
 Public Class clsTools
-    Public Shared ServiceURL As String = "http://updates.example/service.asmx"
+    Public Shared ServiceURL As String = If(Configuration.ConfigurationManager.AppSettings("ServiceURL"), "http://updates.example/service.asmx")
     Public Shared UpdaterFile As String = "Updater.exe"
     Public Shared DownloadResources As Boolean = True
     Public Shared PSW As String = "YOUR_PASSWORD"

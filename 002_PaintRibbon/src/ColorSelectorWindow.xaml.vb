@@ -45,6 +45,7 @@ Public Class ColorSelectorWindow
 
         Dim c As System.Windows.Media.Color = DirectCast(e.NewValue, System.Windows.Media.Color)
         Dim hsl As HslColor = HslColor.FromColor(c)
+        colorWheel.HslColor = hsl
 
         ' Each RGB track keeps the other two channels and runs only its own from 0 to 255, always
         ' at full alpha.
@@ -91,6 +92,14 @@ Public Class ColorSelectorWindow
     Private Sub btnDefault_Click(sender As Object, e As RoutedEventArgs)
         UIModel.ForeColor = Colors.Black
         UIModel.BackColor = Colors.White
+    End Sub
+
+    Private Sub colorPalette_ColorChanged(sender As Object, e As EventArgs) Handles colorPalette.ColorChanged
+        Me.CurrentColor = colorPalette.SelectedColor
+    End Sub
+
+    Private Sub colorWheel_ColorChanged(sender As Object, e As EventArgs) Handles colorWheel.ColorChanged
+        Me.CurrentColor = HslColor.ToColor(colorWheel.HslColor)
     End Sub
 
     Private Sub colorsSelector_Checked(sender As Object, e As RoutedEventArgs)

@@ -123,7 +123,7 @@ Partial Public Class ColorWheel
                 x = (centerX + (rx * Math.Cos(radians)))
                 y = (centerY + (rx * Math.Sin(radians)))
 
-                hsl.S = saturation
+                hsl.S = saturation / 100
                 hsl.L = 1 - (saturation / 100 * 0.5)
                 ' Data is row-major: index = y × Width + x.
                 mLayer.Data(CInt(y) * mLayer.Width + CInt(x)) = PaintUtilities.ConvertFromRGBToPixel(PaintRibbon.HslColor.ToColor(hsl))

@@ -119,7 +119,7 @@ Partial Public MustInherit Class CursorEditorBase
             oldX = 0
         End If
         If newX + newWidth > Me.Layer.Width Then
-            UIModel.CurrentSelector.Width = Me.Layer.Width - newX
+            UIModel.CurrentSelector.Width = Me.Layer.Width - UIModel.CurrentSelector.X
         End If
         If newY < 0 Then
 
@@ -130,7 +130,7 @@ Partial Public MustInherit Class CursorEditorBase
             oldY = 0
         End If
         If newY + newHeight > Me.Layer.Height Then
-            UIModel.CurrentSelector.Height = Me.Layer.Height - newY
+            UIModel.CurrentSelector.Height = Me.Layer.Height - UIModel.CurrentSelector.Y
         End If
 
         ' The mask gets the shape's unclipped rectangle, not the clipped values set above.
@@ -158,6 +158,14 @@ Partial Public MustInherit Class CursorEditorBase
     ''' </summary>
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Input.MouseButtonEventArgs)
         mEditing = False
+    End Sub
+    ''' <summary>
+    ''' Starts a drag of the shape from the pointer's position.
+    ''' </summary>
+    Public Sub image_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+        mEditing = True
+        mOrigin = e.GetPosition(Me)
+        mOld = New Point(Canvas.GetLeft(mShape), Canvas.GetTop(mShape))
     End Sub
     Public Sub image_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         mEditing = False

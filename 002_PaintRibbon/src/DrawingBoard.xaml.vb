@@ -136,6 +136,7 @@ Partial Public Class DrawingBoard
             ' Nearest-neighbour keeps pixels hard-edged when zoomed in.
             RenderOptions.SetBitmapScalingMode(i, BitmapScalingMode.NearestNeighbor)
             i.Source = currentLayer.Image
+            i.Visibility = If(currentLayer.Visible, Visibility.Visible, Visibility.Collapsed)
             layerContainer.Children.Add(i)
         Next
         ' These explicit calls are needed when Scale is already 1, because then setting it raises
@@ -520,7 +521,7 @@ Partial Public Class DrawingBoard
 
     Private Sub adorner_DragCompleted(ByVal sender As Object, ByVal e As EventArgs)
         Dim cropAdorner As CanvasAdorner = sender
-        Dim crop As Rect = cropAdorner.CroppedSize
+        Dim crop As Size = cropAdorner.CroppedSize
 
         ' A crop matching the document size is ignored. Only the crop's size is passed on, not its
         ' position, and CInt rounds halves to even.

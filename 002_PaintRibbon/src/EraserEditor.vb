@@ -127,8 +127,8 @@ Public Class EraserEditor
         x2 = x2 + thickness
         y2 = y2 + thickness
 
-        x2 = If(x2 > Layer.Width, Layer.Width, x2)
-        y2 = If(y2 > Layer.Height, Layer.Height, y2)
+        x2 = If(x2 > Layer.Width - 1, Layer.Width - 1, x2)
+        y2 = If(y2 > Layer.Height - 1, Layer.Height - 1, y2)
 
         For x = x1 To x2
             For y = y1 To y2

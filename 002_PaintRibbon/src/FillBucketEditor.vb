@@ -16,10 +16,10 @@ Public Class FillBucketEditor
         UndoService.PushUndo(CType(UIModel.CurrentDocument.SelectedLayer, Layer), bounds)
 
         Dim a As Integer = UIModel.ForeColor.A
-        Dim r As Integer = UIModel.ForeColor.R
-        Dim g As Integer = UIModel.ForeColor.G
-        Dim b As Integer = UIModel.ForeColor.B
-        ' Packs ARGB into one integer: A 255, R 16, G 32, B 48 gives &HFF102030.
+        Dim r As Integer = UIModel.ForeColor.R * a \ 255
+        Dim g As Integer = UIModel.ForeColor.G * a \ 255
+        Dim b As Integer = UIModel.ForeColor.B * a \ 255
+        ' Packs premultiplied ARGB, as the layer holds: A 255, R 16, G 32, B 48 gives &HFF102030.
         Dim replacement As Integer = (a << 24) Or (r << 16) Or (g << 8) Or b
         Dim pos As Point = e.GetPosition(Me)
         Dim target As Integer

@@ -43,7 +43,7 @@ Public Class LineEditor
 
         mEditing = True
 
-        Cursor = CType(FindResource("CursorEraserMouseDown"), TextBlock).Cursor
+        Cursor = CType(FindResource("CursorLine"), TextBlock).Cursor
 
         mOrigin = e.GetPosition(Me)
         mShape = New Line

@@ -4,16 +4,6 @@ Partial Public Class MainWindow
     Inherits Fluent.RibbonWindow
 
 #Region " Updater "
-    Private Declare Sub Sleep Lib "kernel32" (ByVal dwMilliseconds As Long)
-
-    'UI Widgets
-    Delegate Sub DoUpdateTextArea(ByVal MSG As String)
-    Delegate Sub DoUpdateUpdateLinkAction(ByVal MSG As String)
-    Delegate Sub DoUpdateLinkRegistration(ByVal MSG As String)
-    Delegate Sub DoSetLinkAction(ByVal Enabled As Boolean)
-    Delegate Sub DoSetRegistration(ByVal Enabled As Boolean)
-    Delegate Sub DoUpdateLinkActionWidth(ByVal Width As Double)
-
     'Updater UI
     Private Sub UpdateTextArea(ByVal MSG As String)
         If txtComments.Dispatcher.Thread Is Threading.Thread.CurrentThread Then
@@ -471,7 +461,6 @@ Partial Public Class MainWindow
                 If IsRegistered Then
                     SetLinkAction(False)
                     UpdateLinkRegistration("Click to Download Registered Version")
-                    lnkRegister.Content = "Click to Download Registered Version"
                     SetRegistration(True)
                 Else
                     UpdateLinkRegistration("Register now")
@@ -548,9 +537,9 @@ Partial Public Class MainWindow
                 IsAutoChecking = True
                 If mAction = WorkerActions.Idle Then
                     mAction = WorkerActions.StopProcess
-                    BGWUpdates.RunWorkerAsync()
+                    Dispatcher.Invoke(New Action(AddressOf BGWUpdates.RunWorkerAsync))
                 ElseIf mAction = WorkerActions.UpdatesChecked Then
-                    BGWUpdates.RunWorkerAsync()
+                    Dispatcher.Invoke(New Action(AddressOf BGWUpdates.RunWorkerAsync))
                 End If
             End If
         End If
@@ -606,8 +595,8 @@ Partial Public Class MainWindow
                 fMain.ResetMinutesElapsed(UpdDR("MinutesElapsed"))
                 UpdDR("Interval") = UpdatesInterval.Weekly
             ElseIf chkMonthly.IsChecked Then
-                UpdDR("MinutesElapsed") = (60 * 24 * 7 * 30) '302400
-                UpdDR("MinutesToCount") = (60 * 24 * 7 * 30) '302400
+                UpdDR("MinutesElapsed") = (60 * 24 * 30) '43200
+                UpdDR("MinutesToCount") = (60 * 24 * 30) '43200
                 fMain.ResetMinutesElapsed(UpdDR("MinutesElapsed"))
                 UpdDR("Interval") = UpdatesInterval.Monthly
             ElseIf chkNever.IsChecked Then
@@ -617,6 +606,9 @@ Partial Public Class MainWindow
                 UpdDR("Interval") = UpdatesInterval.Never
             End If
             dsUPD.WriteXml(UpdatesFile, XmlWriteMode.WriteSchema)
+            UpdatingInterval = UpdDR("Interval")
+            MinutesToCount = UpdDR("MinutesToCount")
+            TMRUPD.Enabled = Not IsRegistered AndAlso UpdatingInterval > 0 AndAlso UpdatingInterval < 4
 
         Catch ex As Exception
             ErrMSG = ex.Message

@@ -533,7 +533,7 @@ Partial Public Class MainWindow
         Try
             ' Any exception while opening is reported and False is returned. The current document
             ' and the recent list are left unchanged.
-            Dim document = Document.Open(filePath)
+            Dim document As Document = Document.Open(filePath)
             UIModel.CurrentDocument = document
             ' A document is added to the recent list only after it has opened successfully.
             UIModel.RecentDocuments.Add(New DocumentInfo(document.FileName))

@@ -26,8 +26,8 @@ Partial Public Class MainWindow
     Private mSeconds As Integer = 0
     Private IsWaiting As Boolean = False
     Private UpdatesFile As String = ""
-    Private KEY() As Byte = {0, 0, 0, 0, 0, 0, 0, 0}
-    Private IV() As Byte = {0, 0, 0, 0, 0, 0, 0, 0}
+    Private LicKey() As Byte = {&H5A, &H1C, &H93, &HE7, &H2F, &H64, &HB8, &HD1}
+    Private IV() As Byte = {&H7E, &H21, &HC4, &H58, &H9B, &HD, &HF3, &H36}
     Private ran As New Random
 
     Public Sub New()
@@ -210,6 +210,11 @@ Partial Public Class MainWindow
         Dim clipboardImage As BitmapSource
         Dim imageHeight, imageWidth As Integer
         Dim clipboardBitmap As System.Drawing.Bitmap
+        If pasteToNewLayer Then
+            Dim newLayer As New Layer(UIModel.CurrentDocument.Width, UIModel.CurrentDocument.Height)
+            UIModel.CurrentDocument.AddLayer(newLayer)
+            UIModel.CurrentDocument.SelectedLayer = newLayer
+        End If
         Dim currentLayer As Layer = UIModel.CurrentDocument.SelectedLayer
         clipboardBitmap = CType(System.Windows.Forms.Clipboard.GetImage(), System.Drawing.Bitmap)
         clipboardImage = ClipboardService.GetImage()
@@ -545,6 +550,13 @@ Partial Public Class MainWindow
     End Sub
     Private Sub NewBackstage_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles NewBackstage.Click
         NewDocument()
+    End Sub
+
+    Private Sub RecentDocument_MouseDoubleClick(ByVal sender As Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+        Dim info As DocumentInfo = TryCast(CType(sender, ListBox).SelectedItem, DocumentInfo)
+        If info Is Nothing Then Return
+        MainRibbon.IsBackstageOpen = False
+        OpenDocument(info.FileName)
     End Sub
 
     Private Sub OpenBackstage_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles OpenBackstage.Click

@@ -123,12 +123,6 @@ Module MyWpfExtension
         End Get
     End Property
 
-    ''' <summary>
-    ''' The attribute names the create and dispose methods and the owning property as strings.
-    ''' Renaming Create__Instance__, Dispose__Instance__ or Windows means updating these strings to
-    ''' match.
-    ''' </summary>
-    <Global.Microsoft.VisualBasic.MyGroupCollection("System.Windows.Window", "Create__Instance__", "Dispose__Instance__", "My.MyWpfExtenstionModule.Windows")> _
     <Global.System.ComponentModel.EditorBrowsableAttribute(Global.System.ComponentModel.EditorBrowsableState.Never)> _
     Friend NotInheritable Class MyWindows
 

@@ -241,8 +241,8 @@ Partial Public Class MainWindow
                 If (IsRegistered = True) Then
 
                     If (UpdatingInterval < 4 And UpdatingInterval > 0) Then
-                        If (File.Exists(clsTools.SaveFolder & "\reminder")) Then
-                            If (File.Exists(clsTools.SaveFolder & "\downloads.xsd")) Then
+                        If (File.Exists(clsTools.ResourcesFolder & "\reminder")) Then
+                            If (File.Exists(clsTools.ResourcesFolder & "\downloads.xsd")) Then
                                 If Not CustomeMessageBoxLoaded Then 'Show the remind message
                                     DelaySeconds = 3
                                     TMRDELAY.Enabled = True
@@ -288,21 +288,21 @@ Partial Public Class MainWindow
 
         If CONF.Result = frmMessage.MessageResult.DownloadNow Then
             If MinutesElapsed < 5 Then MinutesElapsed = 5
-            If File.Exists(SaveFolder & "\reminder") Then
-                File.Delete(SaveFolder & "\reminder")
+            If File.Exists(ResourcesFolder & "\reminder") Then
+                File.Delete(ResourcesFolder & "\reminder")
             End If
             CONF = Nothing
             RemiderUsed = True
             mAction = WorkerActions.DownloadUpdates
 
         ElseIf CONF.Result = frmMessage.MessageResult.RemindAndCancel Then
-            If Not File.Exists(SaveFolder & "\reminder") Then
-                File.Create(SaveFolder & "\reminder").Close()
+            If Not File.Exists(ResourcesFolder & "\reminder") Then
+                File.Create(ResourcesFolder & "\reminder").Close()
             End If
 
         ElseIf CONF.Result = frmMessage.MessageResult.Cancel Then
             RemiderUsed = False
-            File.Delete(SaveFolder & "\reminder")
+            File.Delete(ResourcesFolder & "\reminder")
 
         End If
 
@@ -373,7 +373,7 @@ Partial Public Class MainWindow
 
             Dim fsInput As FileStream = New FileStream(LicFile, FileMode.Open, FileAccess.Read)
             Dim desencrypt As DESCryptoServiceProvider = New DESCryptoServiceProvider
-            Dim csencrypt As CryptoStream = New CryptoStream(fsInput, desencrypt.CreateDecryptor(KEY, IV), CryptoStreamMode.Read)
+            Dim csencrypt As CryptoStream = New CryptoStream(fsInput, desencrypt.CreateDecryptor(LicKey, IV), CryptoStreamMode.Read)
 
             retDS = New lic
             retDS.ReadXml(csencrypt, System.Data.XmlReadMode.ReadSchema)
@@ -398,7 +398,7 @@ Partial Public Class MainWindow
             Dim desencrypt As DESCryptoServiceProvider = _
                 New DESCryptoServiceProvider()
             Dim encryptor As ICryptoTransform = _
-                desencrypt.CreateEncryptor(KEY, IV)
+                desencrypt.CreateEncryptor(LicKey, IV)
             csencrypt = New CryptoStream(fsOutput, _
                                     encryptor, CryptoStreamMode.Write)
 

@@ -55,6 +55,22 @@ Partial Public Class StarEditor
 
         Me.Children.Add(mShape)
     End Sub
+    ''' <summary>
+    ''' The first point lies toward the pointer at mRadius; the 2 x mSides points alternate between
+    ''' the outer radius and an inner one of 0.4 of it, Pi / mSides apart.
+    ''' </summary>
+    Private Sub HandleMouseMove(ByVal e As System.Windows.Input.MouseEventArgs)
+        If mEditing And CanRender Then
+            Dim pt As Point = e.GetPosition(Me)
+            mRadius = Math.Sqrt((pt.X - mCenter.X) ^ 2 + (pt.Y - mCenter.Y) ^ 2)
+            mAlpha = Math.Atan2(pt.Y - mCenter.Y, pt.X - mCenter.X)
+            For i As Integer = 0 To (mSides * 2) - 1
+                Dim radius As Double = If(i Mod 2 = 0, mRadius, mRadius * 0.4)
+                Dim angle As Double = mAlpha + i * Math.PI / mSides
+                mShape.Points(i) = New Point(mCenter.X + radius * Math.Cos(angle), mCenter.Y + radius * Math.Sin(angle))
+            Next
+        End If
+    End Sub
     Private Sub HandleMouseUp(ByVal e As System.Windows.Input.MouseEventArgs)
         If mEditing And CanRender Then
             mEditing = False

@@ -14,7 +14,7 @@ Public Class WindowTitleConverter
 
         Dim doc As Document = CType(value, Document)
         Dim appendChar As String = If(doc.IsSaved, String.Empty, "*")
-        Return String.Format("{0} - PaintRibbon{1}", doc.FileName, appendChar)
+        Return String.Format("{0} - PaintRibbon{1}", IO.Path.GetFileNameWithoutExtension(doc.FileName), appendChar)
     End Function
 
     Public Function ConvertBack(ByVal value As Object, ByVal targetType As Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements IValueConverter.ConvertBack

@@ -17,7 +17,7 @@ Public Class WpfBitmapSerializer
         Dim newDoc = New Document(imageSource.PixelWidth, imageSource.PixelHeight)
         Dim newLayer = New Layer(imageSource.PixelWidth, imageSource.PixelHeight)
         newLayer.Name = "Background"
-        imageSource.CopyPixels(newLayer.Data, newLayer.Stride, 0)
+        Call New FormatConvertedBitmap(imageSource, PixelFormats.Pbgra32, Nothing, 0).CopyPixels(newLayer.Data, newLayer.Stride, 0)
         Dim i As Integer = 0
         ' Fully transparent pixels are zeroed entirely, so colour bits left under alpha 0 are
         ' dropped. Indexing treats Data as one element per pixel and Width elements per row, with
