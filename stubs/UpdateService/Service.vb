@@ -120,7 +120,7 @@ Public Module Service
                 Dim ds As New Updates
                 ds.Tables("tblApp").Rows.Add(FileVersion(exe.FullName), exe.Name, FileVersionInfo.GetVersionInfo(exe.FullName).FileDescription, exe.Length)
                 If XmlConvert.ToBoolean(arg("DownloadResources")) Then
-                    For Each fi As FileInfo In New DirectoryInfo(folder).GetFiles()
+                    For Each fi As FileInfo In New DirectoryInfo(folder).GetFiles().OrderBy(Function(f) f.Name)
                         If fi.Name <> exe.Name Then ds.Tables("tblRes").Rows.Add(fi.Name, fi.Name, "", fi.Length, fi.LastWriteTime.ToFileTime)
                     Next
                 End If

@@ -16,11 +16,12 @@ Public Class UpdaterTests
 
     Public Sub New()
         PutProgram("updates/PaintRibbon/Free")
-        Put("updates/PaintRibbon/Free/a.dat", "server a")
-        Put("updates/PaintRibbon/Free/b.dat", "server b")
-        Put("updates/PaintRibbon/Free/c.dat", "server c")
+        ' A large file before a small one: the byte count must start again for each download.
+        Put("updates/PaintRibbon/Free/a.dat", New String("A"c, 1000))
+        Put("updates/PaintRibbon/Free/b.dat", "B")
+        Put("updates/PaintRibbon/Free/c.dat", "C")
         PutProgram("updates/PaintRibbon/Pro")
-        Put("updates/PaintRibbon/Pro/a.dat", "server a")
+        Put("updates/PaintRibbon/Pro/a.dat", New String("A"c, 1000))
         Put("program/PaintRibbon.exe", "old program")
         Directory.CreateDirectory(Res)
         Dim probe As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
@@ -40,10 +41,10 @@ Public Class UpdaterTests
         Directory.Delete(Root, True)
     End Sub
 
-    Private Sub Put(ByVal RelPath As String, ByVal Content As String, Optional ByVal AgeDays As Integer = 0)
+    Private Sub Put(ByVal RelPath As String, ByVal Text As String, Optional ByVal AgeDays As Integer = 0)
         Dim f As String = Path.Combine(Root, RelPath)
         Directory.CreateDirectory(Path.GetDirectoryName(f))
-        File.WriteAllText(f, Content)
+        File.WriteAllText(f, Text)
         File.SetLastWriteTime(f, Date.Now.AddDays(AgeDays))
     End Sub
 
@@ -76,25 +77,50 @@ Public Class UpdaterTests
         ds.WriteXml(Path.Combine(Res, "downloads.xsd"), Data.XmlWriteMode.WriteSchema)
     End Sub
 
+    Private Shared UI As Control, Runs As Integer
+
     ''' <summary>
-    ''' Runs Body on its own UI thread, closes every message box it shows and returns their titles.
+    ''' One UI thread for all tests, as the Updater has one: under Mono, Windows Forms does not
+    ''' serve a second thread well once the first has ended. Each Application.Exit ends one run of
+    ''' its loop.
     ''' </summary>
-    Private Function RunUI(ByVal Body As Action) As List(Of String)
-        Dim titles As New List(Of String), closed As New HashSet(Of Form)
-        Dim t As New Threading.Thread(Sub() Body())
+    Private Shared Sub StartUI()
+        Dim ready As New Threading.ManualResetEvent(False)
+        Dim t As New Threading.Thread(Sub()
+                                          UI = New Control()
+                                          UI.Handle.ToString()
+                                          ready.Set()
+                                          Do
+                                              Application.Run()
+                                              Threading.Interlocked.Increment(Runs)
+                                          Loop
+                                      End Sub)
         t.IsBackground = True
         t.SetApartmentState(Threading.ApartmentState.STA)
         t.Start()
+        ready.WaitOne()
+    End Sub
+
+    ''' <summary>
+    ''' Runs Body on the UI thread, closes the message boxes it shows and returns their titles once
+    ''' the Updater has ended after one.
+    ''' </summary>
+    Private Function RunUI(ByVal Body As Action) As List(Of String)
+        Dim titles As New List(Of String), closed As New HashSet(Of Form), runsAtBox As Integer = Integer.MaxValue
+        If UI Is Nothing Then StartUI()
+        UI.BeginInvoke(Body)
         Dim deadline As Date = Date.Now.AddSeconds(60)
-        While Not t.Join(100) AndAlso Date.Now < deadline
+        While Runs <= runsAtBox AndAlso Date.Now < deadline
+            Threading.Thread.Sleep(100)
             For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
                 If f.GetType().Name.Contains("MessageBox") AndAlso closed.Add(f) Then
                     titles.Add(f.Text)
+                    runsAtBox = Runs
                     f.BeginInvoke(New Action(AddressOf f.Close))
                 End If
             Next
         End While
-        Assert.False(t.IsAlive, "The updater did not end.")
+        Assert.True(Runs > runsAtBox, "The updater did not end: " & String.Join(",", titles))
         Return titles
     End Function
 
@@ -102,7 +128,6 @@ Public Class UpdaterTests
         pMod.Arguments(2) = "Act:" & Action
         Return RunUI(Sub()
                          Dim c As New clsMain("PaintRibbon", "Free", Action)
-                         Application.Run()
                      End Sub)
     End Function
 
@@ -113,14 +138,14 @@ Public Class UpdaterTests
 
     <Fact>
     Public Sub ShowAndDownloadUpdatesReplacesMissingAndOlderFiles()
-        Put("program/PaintRibbon Resources/b.dat", "local b", -30)
-        Put("program/PaintRibbon Resources/c.dat", "local c", 30)
+        Put("program/PaintRibbon Resources/b.dat", "b", -30)
+        Put("program/PaintRibbon Resources/c.dat", "c", 30)
         WriteDownloads(UPD.ApplicationTypes.Free)
         Assert.Equal({"Success"}, RunUpdater("ShowAndDownloadUpdates"))
         Assert.Equal(Content("updates/PaintRibbon/Free/PaintRibbon.exe"), Content("program/PaintRibbon.exe"))
-        Assert.Equal("server a", Content("program/PaintRibbon Resources/a.dat"))
-        Assert.Equal("server b", Content("program/PaintRibbon Resources/b.dat"))
-        Assert.Equal("local c", Content("program/PaintRibbon Resources/c.dat"))
+        Assert.Equal(New String("A"c, 1000), Content("program/PaintRibbon Resources/a.dat"))
+        Assert.Equal("B", Content("program/PaintRibbon Resources/b.dat"))
+        Assert.Equal("c", Content("program/PaintRibbon Resources/c.dat"))
         Assert.False(File.Exists(Path.Combine(Res, "downloads.xsd")))
     End Sub
 
@@ -129,7 +154,7 @@ Public Class UpdaterTests
         WriteDownloads(UPD.ApplicationTypes.Pro)
         RunUpdater("DownloadProVersion")
         Assert.Equal(Content("updates/PaintRibbon/Pro/PaintRibbon.exe"), Content("program/PaintRibbon.exe"))
-        Assert.Equal("server a", Content("program/PaintRibbon Resources/a.dat"))
+        Assert.Equal(New String("A"c, 1000), Content("program/PaintRibbon Resources/a.dat"))
         Assert.False(File.Exists(Path.Combine(Res, "downloads.xsd")))
     End Sub
 
@@ -145,7 +170,7 @@ Public Class UpdaterTests
     <Fact>
     Public Sub AResourceNameOutsideTheResourcesFolderIsRefused()
         ' Without the refusal the service would serve this file and it would land in program/.
-        Put("updates/PaintRibbon/x", "server x")
+        Put("updates/PaintRibbon/x", "X")
         WriteDownloads(UPD.ApplicationTypes.Free, "../x")
         Assert.Equal({"Error"}, RunUpdater("ShowAndDownloadUpdates"))
         Assert.Equal("Invalid resource file name.", clsTools.ErrMSG)
