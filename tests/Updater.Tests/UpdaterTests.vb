@@ -190,4 +190,11 @@ Public Class UpdaterTests
         Dim reg As Data.DataSet = New UPD.kaneupd().RegisterApp("123-456", "")
         Assert.Equal(False, reg.Tables("tblReg").Rows(0)("Success"))
     End Sub
+
+    <Fact>
+    Public Sub TheUpdateCheckComparesEachVersionPartAsANumber()
+        Assert.Equal(clsTools.Versions.Newer, clsTools.CompareVersions("1.2.0.0", "1.10.0.0"))
+        Assert.Equal(clsTools.Versions.Older, clsTools.CompareVersions("1.0.0.2", "1.0.0.1"))
+        Assert.Equal(clsTools.Versions.Same, clsTools.CompareVersions("1.0.0.0", "1.0.0.0"))
+    End Sub
 End Class
