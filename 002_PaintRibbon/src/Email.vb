@@ -67,10 +67,6 @@ Public Class Email
         Dim result As Integer
 
         For Each filePath As String In mAttachments
-            If Not File.Exists(filePath) Then
-                MessageBox.Show("The image must be saved before sending it by e-mail.")
-                Return
-            End If
             files.Add(New MapiFileDesc With {.nPosition = -1, .lpszPathName = Path.GetFullPath(filePath), .lpszFileName = Path.GetFileName(filePath)})
         Next
 

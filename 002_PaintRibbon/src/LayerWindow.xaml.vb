@@ -50,7 +50,6 @@ Public Class LayerWindow
         layer.Name = "Layer " & mDocument.Layers.Count
         mDocument.AddLayer(layer)
         mDocument.SelectedLayer = layer
-        mDocument.IsSaved = False
     End Sub
 
     ''' <summary>
@@ -61,7 +60,6 @@ Public Class LayerWindow
         Dim index As Integer = mDocument.Layers.IndexOf(mDocument.SelectedLayer)
         mDocument.RemoveLayer(mDocument.SelectedLayer)
         mDocument.SelectedLayer = CType(mDocument.Layers(Math.Max(index - 1, 0)), Layer)
-        mDocument.IsSaved = False
     End Sub
 
     Private Sub btnUp_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnUp.Click
@@ -80,7 +78,6 @@ Public Class LayerWindow
         If index < 0 OrElse index + steps < 0 OrElse index + steps >= mDocument.Layers.Count Then Return
         mDocument.Layers.Move(index, index + steps)
         lstLayers.SelectedItem = mDocument.SelectedLayer
-        mDocument.IsSaved = False
     End Sub
 
     Private Sub btnMerge_Click(ByVal sender As Object, ByVal e As RoutedEventArgs) Handles btnMerge.Click
