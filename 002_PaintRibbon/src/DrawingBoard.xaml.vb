@@ -202,12 +202,14 @@ Partial Public Class DrawingBoard
         ElseIf (e.Action = System.Collections.Specialized.NotifyCollectionChangedAction.Move) Then
             Dim l2move As Layer = UIModel.CurrentDocument.Layers(e.OldStartingIndex)
             Dim l2insert As Layer = UIModel.CurrentDocument.Layers(e.NewStartingIndex)
-            ' The Image elements stay in place. Only the Source of the two images at the old and
-            ' new index is reassigned from the list as it is after the move.
+            ' The Image elements stay in place. The Source and Visibility of the two images at the
+            ' old and new index are reassigned from the list as it is after the move.
             Dim i2move As Image = layerContainer.Children(e.OldStartingIndex)
             i2move.Source = l2move.Image
+            i2move.Visibility = If((l2move.Visible), Visibility.Visible, Visibility.Collapsed)
             Dim i2insert As Image = layerContainer.Children(e.NewStartingIndex)
             i2insert.Source = l2insert.Image
+            i2insert.Visibility = If((l2insert.Visible), Visibility.Visible, Visibility.Collapsed)
 
         End If
 

@@ -21,30 +21,24 @@ Public Class EllipseSelectionEditor
     End Function
 
     ''' <summary>
-    ''' The mask is the ellipse inscribed in the marquee; the box is then clipped to the layer, and
-    ''' Nothing is returned when no part of it lies on the layer.
+    ''' The mask is the part of the ellipse inscribed in the marquee that lies on the layer, so the
+    ''' selection's source is the clipped box itself; Nothing when no part of it lies on the layer.
     ''' </summary>
     Protected Overrides Function OnCreateSelection(ByVal shape As Shape) As SelectionBase
         Dim box As Int32Rect = UIModel.NormalizeBounds(Canvas.GetLeft(shape), Canvas.GetTop(shape), shape.Width, shape.Height)
         Dim clip As Int32Rect = OnNormalizeBounds(box)
         If clip.Width <= 0 OrElse clip.Height <= 0 Then Return Nothing
 
-        Dim mask(box.Width * box.Height - 1) As Integer
-        For y As Integer = 0 To box.Height - 1
-            For x As Integer = 0 To box.Width - 1
-                Dim dx As Double = (x + 0.5) / box.Width - 0.5
-                Dim dy As Double = (y + 0.5) / box.Height - 0.5
-                If dx * dx + dy * dy <= 0.25 Then mask(y * box.Width + x) = &HFF000000
+        Dim mask(clip.Width * clip.Height - 1) As Integer
+        For y As Integer = 0 To clip.Height - 1
+            For x As Integer = 0 To clip.Width - 1
+                Dim dx As Double = (x + clip.X - box.X + 0.5) / box.Width - 0.5
+                Dim dy As Double = (y + clip.Y - box.Y + 0.5) / box.Height - 0.5
+                If dx * dx + dy * dy <= 0.25 Then mask(y * clip.Width + x) = &HFF000000
             Next
         Next
 
-        Dim selection As New AreaSelection(box.X, box.Y, box.Width, box.Height, mask)
-        selection.X = clip.X
-        selection.Y = clip.Y
-        selection.Width = clip.Width
-        selection.Height = clip.Height
-        selection.SetSelectionMask(box.X, box.Y, box.Width, box.Height)
-        Return selection
+        Return New AreaSelection(clip.X, clip.Y, clip.Width, clip.Height, mask)
     End Function
 
 End Class

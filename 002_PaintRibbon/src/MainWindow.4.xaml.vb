@@ -514,6 +514,13 @@ Partial Public Class MainWindow
         UIModel.ApplyGrayscaleFilter(UIModel.CurrentDocument.SelectedLayer)
     End Sub
 
+    Private Sub Sepia_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Sepia.Click
+        ' The layer is pushed before the filter runs, so Undo restores the pixels as they were
+        ' before sepia.
+        UndoService.PushUndo(UIModel.CurrentDocument.SelectedLayer)
+        UIModel.ApplySepiaFilter(UIModel.CurrentDocument.SelectedLayer)
+    End Sub
+
     Private Sub InvertSelection_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles InvertSelection.Click
         If UIModel.CurrentSelector Is Nothing Then Return
         ' The cursor editor is recreated after the inversion so that it holds the inverted

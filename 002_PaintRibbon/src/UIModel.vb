@@ -432,6 +432,36 @@ Public Class UIModel
     End Sub
 
     ''' <summary>
+    ''' Tones layer.Data sepia in place, like ApplyGrayscaleFilter. Alpha is kept unchanged; the
+    ''' pixels are premultiplied, so no channel is let past alpha.
+    ''' </summary>
+    Public Shared Sub ApplySepiaFilter(ByVal layer As Layer)
+        Dim alpha As Integer
+        Dim red As Integer
+        Dim green As Integer
+        Dim blue As Integer
+        Dim index As Integer
+        Dim data As Integer() = layer.Data
+
+        For row As Integer = 0 To layer.Height - 1
+            For column As Integer = 0 To layer.Width - 1
+                index = row * layer.Width + column
+                alpha = (data(index) >> 24) And &HFF
+                red = (data(index) >> 16) And &HFF
+                green = (data(index) >> 8) And &HFF
+                blue = (data(index)) And &HFF
+
+                data(index) = alpha << 24 Or _
+                    Math.Min(CType(0.393 * red + 0.769 * green + 0.189 * blue, Integer), alpha) << 16 Or _
+                    Math.Min(CType(0.349 * red + 0.686 * green + 0.168 * blue, Integer), alpha) << 8 Or _
+                    Math.Min(CType(0.272 * red + 0.534 * green + 0.131 * blue, Integer), alpha)
+            Next
+        Next
+
+        layer.Invalidate()
+    End Sub
+
+    ''' <summary>
     ''' Builds a layer-sized mask in which selected pixels become 0 and all others become the fill
     ''' colour. The new selection is then cropped to the bounds of that mask. CurrentDocument and
     ''' its SelectedLayer must not be Nothing.
