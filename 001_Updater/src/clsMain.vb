@@ -44,8 +44,8 @@ Public Class clsMain
                 Dim clsF As New clsMain(appName, appVersion, Action)
                 fDummy = New frmDummy
                 ' Blocks until Application.Exit is called, keeping the mutex held for the whole
-                ' run.
-                Application.Run(fDummy)
+                ' run; a run that the constructor ended with an error has no loop to enter.
+                If clsF.Exc.Length = 0 Then Application.Run(fDummy)
                 mtxGate.ReleaseMutex()
             End If
         Finally
@@ -65,6 +65,7 @@ Public Class clsMain
         ' Runs on the UI thread before the worker starts, because the worker loops over the Items
         ' that ShowUpdates fills here.
         ParseArguments()
+        If Exc.Length > 0 Then Exit Sub
         PROG.IsUpdating = True
         PROG.TopMost = True
         PROG.SetPercent(0)
@@ -112,7 +113,7 @@ Public Class clsMain
 
                         countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
                         DS += countGet
-                        Dim currentValue As Int16 = DS * 100 / responceLength
+                        Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
                         If countGet = 0 Then
                             Exit Do
                         End If
@@ -183,7 +184,7 @@ Public Class clsMain
 
                                 countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
                                 DS += countGet
-                                Dim currentValue As Int16 = DS * 100 / responceLength
+                                Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
                                 If countGet = 0 Then
                                     Exit Do
                                 End If
@@ -224,8 +225,8 @@ Public Class clsMain
             Exc = ex.Message
         End Try
 
-        ' Any failure above ends the updater; a successful Pro download also exits since nothing
-        ' else is queued.
+        ' Any failure above ends the updater: the constructor then shows no progress and starts no
+        ' worker. A successful Pro download also exits since nothing else is queued.
         If Exc.Length > 0 Then
             MsgBox("The updater has caused an error and will be closed.", MsgBoxStyle.Critical, "Error")
             Application.Exit()
@@ -284,7 +285,7 @@ Public Class clsMain
                     ' case-insensitive comparison.
                     If LCase(searchAppName).Equals(LCase(mAppName & ".exe")) Then
                         'Close the application from running
-                        For Each itm In GetObject("winmgmts:").ExecQuery("Select * from Win32_Process where Name='" & searchAppName.Replace("\", "\\").Replace("'", "\'") & "'")
+                        For Each itm In GetObject("winmgmts:").ExecQuery("Select * from Win32_Process where ProcessId=" & oProc.Id)
                             appInstancePath = IO.Path.GetDirectoryName(itm.executablepath)
                             ' Only the instance started from the updater's own folder is killed;
                             ' copies elsewhere keep running.
@@ -438,7 +439,7 @@ Public Class clsMain
 
                             countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
                             DS += countGet
-                            Dim currentValue As Int16 = DS * 100 / responceLength
+                            Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
                             If countGet = 0 Then
                                 Exit Do
                             End If
@@ -499,7 +500,7 @@ Public Class clsMain
 
                             countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
                             DS += countGet
-                            Dim currentValue As Int16 = DS * 100 / responceLength
+                            Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
                             If countGet = 0 Then
                                 Exit Do
                             End If

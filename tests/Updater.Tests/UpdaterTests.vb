@@ -168,6 +168,15 @@ Public Class UpdaterTests
     End Sub
 
     <Fact>
+    Public Sub AFailedProDownloadEndsWithTheErrorAndStartsNoWorker()
+        ' The Pro download takes its resources from the edition's folder.
+        WriteDownloads(UPD.ApplicationTypes.Pro)
+        File.Delete(Path.Combine(Root, "updates/PaintRibbon/Free/a.dat"))
+        Assert.Equal({"Error"}, RunUpdater("DownloadProVersion"))
+        Assert.Empty(Application.OpenForms.OfType(Of frmProgress)())
+    End Sub
+
+    <Fact>
     Public Sub AResourceNameOutsideTheResourcesFolderIsRefused()
         ' Without the refusal the service would serve this file and it would land in program/.
         Put("updates/PaintRibbon/x", "X")
