@@ -52,11 +52,11 @@ Public Class clsTools
         Dim s() As String = CurrentVersion.Split(".")
         Dim r() As String = RemoteVersion.Split(".")
         Dim n1, n2, n3, n4, r1, r2, r3, r4 As Integer
-        'Current Version
-        n1 = s(0) : n2 = s(1) : n3 = s(2) : n4 = s(3)
-        'Remote Version
-        r1 = r(0) : r2 = r(1) : r3 = r(2) : r4 = r(3)
         Try
+            'Current Version
+            n1 = s(0) : n2 = s(1) : n3 = s(2) : n4 = s(3)
+            'Remote Version
+            r1 = r(0) : r2 = r(1) : r3 = r(2) : r4 = r(3)
             If r1 > n1 Then
                 ver = Versions.Newer
                 Return ver

@@ -260,6 +260,7 @@ Partial Public Class ColorPalette
         ' WrapPanel wraps.
         Me.Width = 192
         Me.Height = 72
-        PopulateItems()
+        ' Loaded is raised again each time the palette is shown anew; the swatches are made once.
+        If Me.root.Children.Count = 0 Then PopulateItems()
     End Sub
 End Class

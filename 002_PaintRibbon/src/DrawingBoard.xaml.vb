@@ -125,6 +125,7 @@ Partial Public Class DrawingBoard
         If (Not newDocument Is Nothing) Then
             BindDocument(newDocument)
         End If
+        If newDocument Is Nothing Then Return
         container.Width = newDocument.Width
         container.Height = newDocument.Height
         ' One Image per layer, added in collection order. Each child index must equal its layer's

@@ -75,8 +75,8 @@ Public Class MagicWandEditor
         data = New Integer(dataSize - 1) {}
         n = 0
 
-        For y1 = y0 To y0 + h
-            For x1 = x0 To x0 + w
+        For y1 = y0 To y0 + h - 1
+            For x1 = x0 To x0 + w - 1
                 ' n indexes the full layer and i the cropped buffer: x1 = 4, y1 = 2 on a 100-wide
                 ' layer with x0 = 3, y0 = 2, w = 5 gives n = 204, i = 1.
                 n = y1 * mVirtualLayer.Width + x1

@@ -68,12 +68,12 @@ Public Class PaintUtilities
     End Function
 
     Public Shared Function ConvertFromPixelToInch(ByVal pixel As Integer) As Double
-        Return (pixel * 72) / GetSystemDPI()
+        Return pixel / GetSystemDPI()
     End Function
 
     Public Shared Function ConvertFromInchToPixel(ByVal inch As Double) As Integer
         ' CType rounds to the nearest Integer, with halves going to the even neighbour.
-        Return CType(inch / CType(72, Double) * GetSystemDPI(), Integer)
+        Return CType(inch * GetSystemDPI(), Integer)
     End Function
 
     Public Shared Function ConvertFromPixelToCentimet(ByVal pixel As Integer) As Double

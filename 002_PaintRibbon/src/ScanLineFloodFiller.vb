@@ -28,6 +28,7 @@ Public Class ScanLineFloodFiller
                 mBitmapData(currentY * mBitmapWidth + x) = mFillColor
                 currentY += 1
             End While
+            Dim runEnd As Integer = currentY
 
             currentY = y - 1
 
@@ -35,11 +36,13 @@ Public Class ScanLineFloodFiller
                 mBitmapData(currentY * mBitmapWidth + x) = mFillColor
                 currentY -= 1
             End While
+            Dim runStart As Integer = currentY
 
-            ' These four passes walk the painted run and branch sideways. A pixel painted by
-            ' an earlier branch no longer matches the old colour, so it is not entered twice.
+            ' These four passes walk the painted run, and no further, and branch sideways. A pixel
+            ' painted by an earlier branch no longer matches the old colour, so it is not entered
+            ' twice.
             currentY = y
-            While ((currentY < mBitmapHeight) AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor))
+            While ((currentY < runEnd) AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor))
                 ' At x = 0, the index of x - 1 would land on the last pixel of the previous
                 ' row.
                 If (x > 0) Then
@@ -51,7 +54,7 @@ Public Class ScanLineFloodFiller
             End While
 
             currentY = (y - 1)
-            While currentY >= 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY > runStart AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 If x > 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + (x - 1)), mOldColor) Then
                     FloodFill(x - 1, currentY)
                 End If
@@ -59,7 +62,7 @@ Public Class ScanLineFloodFiller
             End While
 
             currentY = y
-            While currentY < mBitmapHeight AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY < runEnd AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 ' At the last column, the index of x + 1 would land on the first pixel of the
                 ' next row.
                 If ((x < (mBitmapWidth - 1)) AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + (x + 1)), mOldColor)) Then
@@ -69,7 +72,7 @@ Public Class ScanLineFloodFiller
             End While
 
             currentY = (y - 1)
-            While currentY >= 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY > runStart AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 If ((x < (mBitmapWidth - 1)) AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + (x + 1)), mOldColor)) Then
                     FloodFill(x + 1, currentY)
                 End If
@@ -96,6 +99,7 @@ Public Class ScanLineFloodFiller
                 otherLayer.Data(currentY * mBitmapWidth + x) = mFillColor
                 currentY += 1
             End While
+            Dim runEnd As Integer = currentY
 
             currentY = y - 1
             While currentY >= 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mOldColor)
@@ -103,9 +107,10 @@ Public Class ScanLineFloodFiller
                 otherLayer.Data(currentY * mBitmapWidth + x) = mFillColor
                 currentY -= 1
             End While
+            Dim runStart As Integer = currentY
 
             currentY = y
-            While currentY < mBitmapHeight AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY < runEnd AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 If x > 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x - 1), mOldColor) Then
                     FloodFill(x - 1, currentY, otherLayer)
                 End If
@@ -113,7 +118,7 @@ Public Class ScanLineFloodFiller
             End While
 
             currentY = y - 1
-            While currentY >= 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY > runStart AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 If x > 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x - 1), mOldColor) Then
                     FloodFill(x - 1, currentY, otherLayer)
                 End If
@@ -121,7 +126,7 @@ Public Class ScanLineFloodFiller
             End While
 
             currentY = y
-            While currentY < mBitmapHeight AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY < runEnd AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 If (x < mBitmapWidth - 1) AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x + 1), mOldColor) Then
                     FloodFill(x + 1, currentY, otherLayer)
                 End If
@@ -129,7 +134,7 @@ Public Class ScanLineFloodFiller
             End While
 
             currentY = y - 1
-            While currentY >= 0 AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
+            While currentY > runStart AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x), mFillColor)
                 If (x < mBitmapWidth - 1) AndAlso CheckColor(mBitmapData(currentY * mBitmapWidth + x + 1), mOldColor) Then
                     FloodFill(x + 1, currentY, otherLayer)
                 End If

@@ -148,10 +148,10 @@ Public MustInherit Class SimpleShapeEditorBase
         End If
 
         If mDeltaY > 0.0 Then
-            mShape.SetValue(Canvas.TopProperty, mOrigin.Y)
+            mShape.SetValue(Canvas.TopProperty, Math.Floor(mOrigin.Y))
             mShape.Height = Math.Abs(mHeight)
         ElseIf mDeltaY < 0.0 Then
-            mShape.SetValue(Canvas.TopProperty, mOrigin.Y - Math.Abs(mHeight))
+            mShape.SetValue(Canvas.TopProperty, Math.Floor(mOrigin.Y) - Math.Abs(mHeight))
             mShape.Height = Math.Abs(mHeight)
         End If
     End Sub

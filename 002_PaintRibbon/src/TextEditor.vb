@@ -109,6 +109,8 @@ Public Class TextEditor
         mText.Style = Me.FindResource("TextBoxControlStyleNoThumb")
 
         RenderToLayer(mText)
+        ' The committed box is gone from the editor, so a later Escape or switch has none to apply.
+        mText = Nothing
     End Sub
     Private Sub CreateTextEditor(ByVal text As String, ByVal position As Point)
         mText = New TextBox

@@ -326,14 +326,14 @@ Public Class UIModel
 
 #Region "Method"
     ''' <summary>
-    ''' The returned document is newly created at the requested size.
+    ''' The returned document is newly created at the requested size and holds each layer resized.
     ''' </summary>
     Public Shared Function Resize(ByVal originalDocument As Document, ByVal width As Integer, ByVal height As Integer) As Document
         Dim layers As LayerList = originalDocument.Layers
-        For Each originalLayer As IPixelSource In layers
-            ResizeLayer(originalLayer, width, height)
-        Next
         Dim newDocument As New Document(width, height)
+        For Each originalLayer As IPixelSource In layers
+            newDocument.AddLayer(ResizeLayer(originalLayer, width, height))
+        Next
         Return newDocument
     End Function
 

@@ -30,6 +30,7 @@ Class frmMessage
 #Region " Forms "
 
     Private Sub btnDownload_Click(sender As Object, e As RoutedEventArgs) Handles btnDownload.Click
+        RSLT = MessageResult.DownloadNow
         My.Settings.BackstageShowUpdates = True
         Me.Close()
     End Sub

@@ -205,5 +205,8 @@ Public Class UpdaterTests
         Assert.Equal(clsTools.Versions.Newer, clsTools.CompareVersions("1.2.0.0", "1.10.0.0"))
         Assert.Equal(clsTools.Versions.Older, clsTools.CompareVersions("1.0.0.2", "1.0.0.1"))
         Assert.Equal(clsTools.Versions.Same, clsTools.CompareVersions("1.0.0.0", "1.0.0.0"))
+        ' A version the rule cannot read is Unknown, not an error.
+        Assert.Equal(clsTools.Versions.Unknown, clsTools.CompareVersions("1.0", "1.0.0.0"))
+        Assert.Equal(clsTools.Versions.Unknown, clsTools.CompareVersions("1.0.0.0", "1.a.0.0"))
     End Sub
 End Class
