@@ -201,16 +201,15 @@ Partial Public Class DrawingBoard
         ElseIf (e.Action = System.Collections.Specialized.NotifyCollectionChangedAction.Remove) Then
             layerContainer.Children.RemoveAt(e.OldStartingIndex)
         ElseIf (e.Action = System.Collections.Specialized.NotifyCollectionChangedAction.Move) Then
-            Dim l2move As Layer = UIModel.CurrentDocument.Layers(e.OldStartingIndex)
-            Dim l2insert As Layer = UIModel.CurrentDocument.Layers(e.NewStartingIndex)
-            ' The Image elements stay in place. The Source and Visibility of the two images at the
-            ' old and new index are reassigned from the list as it is after the move.
-            Dim i2move As Image = layerContainer.Children(e.OldStartingIndex)
-            i2move.Source = l2move.Image
-            i2move.Visibility = If((l2move.Visible), Visibility.Visible, Visibility.Collapsed)
-            Dim i2insert As Image = layerContainer.Children(e.NewStartingIndex)
-            i2insert.Source = l2insert.Image
-            i2insert.Visibility = If((l2insert.Visible), Visibility.Visible, Visibility.Collapsed)
+            ' The Image elements stay in place. The Source and Visibility of each image from the
+            ' old to the new index, the layers between them shifted too, are reassigned from the
+            ' list as it is after the move.
+            For n As Integer = Math.Min(e.OldStartingIndex, e.NewStartingIndex) To Math.Max(e.OldStartingIndex, e.NewStartingIndex)
+                Dim l2show As Layer = UIModel.CurrentDocument.Layers(n)
+                Dim i2show As Image = layerContainer.Children(n)
+                i2show.Source = l2show.Image
+                i2show.Visibility = If((l2show.Visible), Visibility.Visible, Visibility.Collapsed)
+            Next
 
         End If
 
@@ -510,11 +509,14 @@ Partial Public Class DrawingBoard
     Public Sub Left(ByVal delta As Double)
         Dim value As Double = scrollBarWidth.Value
         scrollBarWidth.Value = value - delta
+        ' Value set from code raises no Scroll, so the document is moved here.
+        TranslateX = -scrollBarWidth.Value
     End Sub
 
     Public Sub Right(ByVal delta As Double)
         Dim value As Double = scrollBarWidth.Value
         scrollBarWidth.Value = value + delta
+        TranslateX = -scrollBarWidth.Value
     End Sub
 
 

@@ -321,7 +321,7 @@ Partial Public Class MainWindow
         ' A second 1000 ms wait before reading the clipboard, so the capture is there when
         ' PasteImage runs.
         Sleep(Delay)
-        PasteImage(True)
+        If ClipboardService.ContainsImage() Then PasteImage(True)
     End Sub
 
     Private Sub CutRibbon_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles CutRibbon.Click
@@ -586,7 +586,11 @@ Partial Public Class MainWindow
         ' ShowDialog returns a Nullable Boolean. If treats Nothing the same as False, so only an
         ' explicit OK saves.
         If sfd.ShowDialog Then
-            Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Try
+                Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Catch ex As Exception
+                MessageBox.Show(String.Format("Cannot save file {0}", sfd.FileName) & vbCrLf & String.Format("Error message : {0}", ex.Message), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            End Try
         End If
     End Sub
 
@@ -594,7 +598,11 @@ Partial Public Class MainWindow
         Dim sfd As New Microsoft.Win32.SaveFileDialog
         sfd.Filter = "BMP Image (*.bmp)|*.bmp|All files|*.*"
         If sfd.ShowDialog Then
-            Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Try
+                Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Catch ex As Exception
+                MessageBox.Show(String.Format("Cannot save file {0}", sfd.FileName) & vbCrLf & String.Format("Error message : {0}", ex.Message), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            End Try
         End If
     End Sub
 
@@ -602,7 +610,11 @@ Partial Public Class MainWindow
         Dim sfd As New Microsoft.Win32.SaveFileDialog
         sfd.Filter = "JPEG Image (*.jpg)|*.jpg|All files|*.*"
         If sfd.ShowDialog Then
-            Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Try
+                Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Catch ex As Exception
+                MessageBox.Show(String.Format("Cannot save file {0}", sfd.FileName) & vbCrLf & String.Format("Error message : {0}", ex.Message), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            End Try
         End If
     End Sub
 
@@ -610,7 +622,11 @@ Partial Public Class MainWindow
         Dim sfd As New Microsoft.Win32.SaveFileDialog
         sfd.Filter = "TIFF Image (*.tif)|*.tif|All files|*.*"
         If sfd.ShowDialog Then
-            Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Try
+                Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Catch ex As Exception
+                MessageBox.Show(String.Format("Cannot save file {0}", sfd.FileName) & vbCrLf & String.Format("Error message : {0}", ex.Message), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            End Try
         End If
     End Sub
 
@@ -618,7 +634,11 @@ Partial Public Class MainWindow
         Dim sfd As New Microsoft.Win32.SaveFileDialog
         sfd.Filter = "PRB Image (*.pnt)|*.pnt|All files|*.*"
         If sfd.ShowDialog Then
-            Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Try
+                Document.Save(UIModel.CurrentDocument, sfd.FileName)
+            Catch ex As Exception
+                MessageBox.Show(String.Format("Cannot save file {0}", sfd.FileName) & vbCrLf & String.Format("Error message : {0}", ex.Message), "Error", MessageBoxButton.OK, MessageBoxImage.Error)
+            End Try
         End If
     End Sub
 

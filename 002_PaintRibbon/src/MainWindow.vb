@@ -18,17 +18,17 @@ Partial Public Class MainWindow
 
     Public Function ImageFromWeb(ByVal urlPath As String) As Image
         Dim NewImage As Image = Nothing
-        ' Returns Nothing without contacting urlPath when google.com cannot be pinged, so the
-        ' caller falls back to the embedded image.
-        If My.Computer.Network.Ping("google.com") Then
-            ' CheckURL issues a full request that must succeed before BitmapImage is asked to load
-            ' the same address.
-            If Not CheckURL(urlPath) Then Return NewImage
-        Else
-            Return NewImage
-        End If
-        Dim b As BitmapImage = New BitmapImage()
         Try
+            ' Returns Nothing without contacting urlPath when google.com cannot be pinged, or the
+            ' ping itself fails, so the caller falls back to the embedded image.
+            If My.Computer.Network.Ping("google.com") Then
+                ' CheckURL issues a full request that must succeed before BitmapImage is asked to
+                ' load the same address.
+                If Not CheckURL(urlPath) Then Return NewImage
+            Else
+                Return NewImage
+            End If
+            Dim b As BitmapImage = New BitmapImage()
             ' UriSource has to be set between BeginInit and EndInit. Any exception raised while
             ' building the image yields Nothing, never a half-built Image.
             b.BeginInit()
@@ -51,10 +51,10 @@ Partial Public Class MainWindow
             If Not resFilestream Is Nothing Then
                 ' Only BMP data is decoded here. Any other format throws, is swallowed, and the
                 ' function returns Nothing.
-                Dim bmd As BmpBitmapDecoder = New BmpBitmapDecoder(resFilestream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.Default)
+                Dim bmd As BmpBitmapDecoder = New BmpBitmapDecoder(resFilestream, BitmapCreateOptions.PreservePixelFormat, BitmapCacheOption.OnLoad)
                 readImageFileFromEmbeddedResources = bmd.Frames(0)
                 ' The Finally block still runs on this return, so the stream is closed after the
-                ' first frame is taken.
+                ' first frame is taken; OnLoad has decoded it by then.
                 Return readImageFileFromEmbeddedResources
             End If
             resFilestream.Close()

@@ -105,7 +105,7 @@ Public Class PaintUtilities
         Dim bitmap As New RenderTargetBitmap(CType(visual.Width, Integer), CType(visual.Height, Integer), 96.0, 96.0, System.Windows.Media.PixelFormats.Default)
         bitmap.Render(canvas)
 
-        Dim pixels(CType(visual.Width * visual.Height * 4, Integer)) As Int32
+        Dim pixels(CType(visual.Width * visual.Height, Integer) - 1) As Int32
         bitmap.CopyPixels(pixels, CType(visual.Width * 4, Integer), 0)
 
         Return pixels

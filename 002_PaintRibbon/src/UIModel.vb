@@ -360,9 +360,10 @@ Public Class UIModel
         Dim renderTargetBitmap As New RenderTargetBitmap(bitmapWidth, bitmapHeight, 96.0, 96.0, System.Windows.Media.PixelFormats.Default)
         renderTargetBitmap.Render(canvas)
 
-        SaveBitmapToDisk(renderTargetBitmap)
-
-        Return originalLayer
+        Dim newLayer = CType(originalLayer, Layer).Clone(bitmapWidth, bitmapHeight)
+        renderTargetBitmap.CopyPixels(newLayer.Data, newLayer.Stride, 0)
+        newLayer.Invalidate()
+        Return newLayer
     End Function
 
     ''' <summary>
@@ -567,7 +568,7 @@ Public Class UIModel
         Return value
     End Function
     Public Shared Function GetBlueColor() As Integer
-        Dim value As Integer = &HFFFFFF00
+        Dim value As Integer = &HFF0000FF
         Return value
     End Function
 #End Region

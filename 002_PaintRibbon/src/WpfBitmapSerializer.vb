@@ -13,6 +13,8 @@ Public Class WpfBitmapSerializer
         Dim imageSource = New BitmapImage()
         imageSource.BeginInit()
         imageSource.UriSource = New Uri(filePath)
+        ' Read whole at once, so the file is not held open and can be saved over later.
+        imageSource.CacheOption = BitmapCacheOption.OnLoad
         imageSource.EndInit()
         Dim newDoc = New Document(imageSource.PixelWidth, imageSource.PixelHeight)
         Dim newLayer = New Layer(imageSource.PixelWidth, imageSource.PixelHeight)

@@ -177,7 +177,8 @@ Public Class WpfTransformer
     ''' </summary>
     Public Sub ApplyGrayscale(layer As IPixelSource) Implements ITransformer.ApplyGrayscale
 
-        ' Gray32Float has no alpha channel.
+        ' Gray32Float has no alpha channel, so the layer's own image masks the grey one and its
+        ' alpha is kept.
         Dim formatConvertedBmp = New FormatConvertedBitmap()
         formatConvertedBmp.BeginInit()
         formatConvertedBmp.Source = layer.Image
@@ -187,6 +188,7 @@ Public Class WpfTransformer
 
         mImage = New System.Windows.Controls.Image()
         mImage.Source = formatConvertedBmp
+        mImage.OpacityMask = New ImageBrush(layer.Image)
         mCanvas = New System.Windows.Controls.Canvas()
         mCanvas.Children.Add(mImage)
         mCanvas.Arrange(New Rect(0, 0, layer.Width, layer.Height))
