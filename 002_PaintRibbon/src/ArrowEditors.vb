@@ -67,7 +67,7 @@ Public Class Arrow1Editor
     ''' mEditing check makes this do nothing otherwise.
     ''' </summary>
     Public Overrides Sub NotifyMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If e.LeftButton = MouseButtonState.Released Then
+        If e.LeftButton = MouseButtonState.Released And e.RightButton = MouseButtonState.Released Then
             NotifyMouseUp(e)
             Return
         End If
@@ -162,7 +162,7 @@ Public Class Arrow2Editor
     End Sub
 
     Public Overrides Sub NotifyMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If e.LeftButton = MouseButtonState.Released Then
+        If e.LeftButton = MouseButtonState.Released And e.RightButton = MouseButtonState.Released Then
             NotifyMouseUp(e)
             Return
         End If

@@ -82,13 +82,13 @@ Public Class EditorBase
     End Function
 
     Protected Overridable Function OnGetBounds(ByVal shape As System.Windows.Media.Visual) As Int32Rect
-        ' Empty content yields Int32Rect.Empty; otherwise the bounds are converted to whole
-        ' pixels.
+        ' Empty content yields Int32Rect.Empty; otherwise the bounds are widened to whole pixels,
+        ' so a partly covered edge column or row is inside.
         Dim r1 As Rect = System.Windows.Media.VisualTreeHelper.GetContentBounds(shape)
         If r1 = System.Windows.Rect.Empty Then
             Return Int32Rect.Empty
         End If
-        Dim r2 As New System.Windows.Int32Rect(r1.X, r1.Y, r1.Width, r1.Height)
+        Dim r2 As New System.Windows.Int32Rect(Math.Floor(r1.X), Math.Floor(r1.Y), Math.Ceiling(r1.Right) - Math.Floor(r1.X), Math.Ceiling(r1.Bottom) - Math.Floor(r1.Y))
         Return r2
     End Function
 

@@ -51,7 +51,7 @@ Public Class EraserEditor
     ''' A button released outside the editor would leave editing on, so re-entry ends the stroke.
     ''' </summary>
     Public Overrides Sub NotifyMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If e.LeftButton = Input.MouseButtonState.Released Then
+        If e.LeftButton = Input.MouseButtonState.Released And e.RightButton = Input.MouseButtonState.Released Then
             NotifyMouseUp(e)
         End If
     End Sub

@@ -28,7 +28,7 @@ Public Class LineEditor
     ''' Finishes the line when the button was released outside the editor.
     ''' </summary>
     Public Overrides Sub NotifyMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If e.LeftButton = Input.MouseButtonState.Released Then
+        If e.LeftButton = Input.MouseButtonState.Released And e.RightButton = Input.MouseButtonState.Released Then
             HandleMouseUp(e)
         End If
     End Sub
@@ -61,6 +61,7 @@ Public Class LineEditor
 
         ' When decoration leaves no stroke, the line is never added to the canvas.
         If mShape.Stroke Is Nothing Then
+            mEditing = False
             Return
         End If
 

@@ -106,7 +106,7 @@ Partial Public Class MainWindow
                             read = updpacres.GetResponseStream.Read(fbuffer, 0, 4096)
                             Total += read
                             'Determine Progress percentage
-                            retval = CShort((Total * 100) / (UpdFSize))
+                            retval = If(UpdFSize > 0, CShort((Total * 100) / (UpdFSize)), 0)
 
                             If read = 0 Then Exit Do
                             stream.Write(fbuffer, 0, read)

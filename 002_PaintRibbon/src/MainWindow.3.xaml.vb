@@ -342,8 +342,11 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub ShowFullScreen()
         mIsInFullscreenMode = True
-        ' Both tool windows must already exist here. ShowNormalScreen makes both visible again
-        ' whatever their state was before.
+        ' Both tool windows must already exist here. Hiding them clears their shown flags through
+        ' the bindings, so ShowNormalScreen puts back the flags and window state kept here.
+        mShowColorWindow = UIModel.ShowColorWindow
+        mShowLayerWindow = UIModel.ShowLayerWindow
+        mWindowState = Me.WindowState
         mColorWindow.Visibility = Visibility.Hidden
         mLayerWindow.Visibility = Visibility.Hidden
 
@@ -411,11 +414,11 @@ Partial Public Class MainWindow
     ''' </summary>
     Public Sub ShowNormalScreen()
         mIsInFullscreenMode = False
-        mColorWindow.Visibility = Visibility.Visible
-        mLayerWindow.Visibility = Visibility.Visible
+        UIModel.ShowColorWindow = mShowColorWindow
+        UIModel.ShowLayerWindow = mShowLayerWindow
         Me.Content = Grid
         Me.WindowStyle = Windows.WindowStyle.SingleBorderWindow
-        Me.WindowState = Windows.WindowState.Normal
+        Me.WindowState = mWindowState
         Me.Focus()
     End Sub
 #End Region

@@ -93,6 +93,7 @@ Partial Public Class MainWindow
             previewWindow.Document = xpsDoc.GetFixedDocumentSequence()
             previewWindow.ShowDialog()
         End Using
+        File.Delete(tempFile)
     End Sub
 
     Public Sub MainWindow_Loaded(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs) Handles Me.Loaded
@@ -303,8 +304,10 @@ Partial Public Class MainWindow
 
     Private Sub Screenshot_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Screenshot.Click
         ' The main and tool windows are hidden so they do not appear in the capture. Because their
-        ' visibility is bound TwoWay, hiding and re-showing them also sets ShowColorWindow and
-        ' ShowLayerWindow, leaving both True afterwards.
+        ' visibility is bound TwoWay, hiding them also clears ShowColorWindow and ShowLayerWindow,
+        ' so the flags are kept here and put back, which shows only the windows shown before.
+        Dim showColorWindow As Boolean = UIModel.ShowColorWindow
+        Dim showLayerWindow As Boolean = UIModel.ShowLayerWindow
         Me.Hide()
         Me.mColorWindow.Hide()
         Me.mLayerWindow.Hide()
@@ -316,8 +319,8 @@ Partial Public Class MainWindow
         keyboardevent(VK_Snapshot, 0, 0, 0)
         keyboardevent(VK_Snapshot, 0, 2, 0)
         Me.Show()
-        Me.mColorWindow.Show()
-        Me.mLayerWindow.Show()
+        UIModel.ShowColorWindow = showColorWindow
+        UIModel.ShowLayerWindow = showLayerWindow
         ' A second 1000 ms wait before reading the clipboard, so the capture is there when
         ' PasteImage runs.
         Sleep(Delay)

@@ -116,6 +116,11 @@ Partial Public Class MainWindow
     Private mColorWindow As ColorSelectorWindow
     Private mEditor As EditorBase
     Private mIsInFullscreenMode As Boolean
+    ''' <summary>
+    ''' The tool windows' shown flags and the window state before full screen, put back after it.
+    ''' </summary>
+    Private mShowColorWindow, mShowLayerWindow As Boolean
+    Private mWindowState As WindowState
 
     Private Const KeyEventF_Keydown As Integer = &H0
     Private Const KeyEventF_Keyup As Integer = &H2

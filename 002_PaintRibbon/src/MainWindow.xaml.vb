@@ -457,7 +457,7 @@ Partial Public Class MainWindow
                     If LCase(ProcessFound).Equals(LCase(UpdaterFile)) Then
                         'look for the application directory
 
-                        Dim strQuery As String = "Select * from Win32_Process where Name='" & ProcessFound.Replace("\", "\\").Replace("'", "\'") & "'"
+                        Dim strQuery As String = "Select * from Win32_Process where ProcessId=" & clsProcess.Id
 
                         For Each [drive] As Object In GetObject("winmgmts:").ExecQuery(strQuery)
                             Location = System.IO.Path.GetDirectoryName([drive].executablepath)
@@ -519,7 +519,7 @@ Partial Public Class MainWindow
 
                 ApplicationDataTable = UPDDataset.Tables("tblApp")
                 ResourcesDataTable = UPDDataset.Tables("tblRes")
-                lVersion = CompareVersions(My.Application.Info.Version.ToString, ApplicationDataTable.Rows(0).Item("Version"))
+                If ApplicationDataTable.Rows.Count > 0 Then lVersion = CompareVersions(My.Application.Info.Version.ToString, ApplicationDataTable.Rows(0).Item("Version"))
                 'Check resources files
                 For Each RESDataRow In ResourcesDataTable.Rows
                     If System.IO.File.Exists(resourcesfolder & "\" & RESDataRow.Item("ResFile")) Then

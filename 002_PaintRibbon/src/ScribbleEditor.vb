@@ -28,7 +28,7 @@ Public Class ScribbleEditor
     ''' progress.
     ''' </summary>
     Public Overrides Sub NotifyMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If mEditing And e.LeftButton = Input.MouseButtonState.Released Then
+        If mEditing And e.LeftButton = Input.MouseButtonState.Released And e.RightButton = Input.MouseButtonState.Released Then
             HandleMouseUp(e)
         End If
     End Sub

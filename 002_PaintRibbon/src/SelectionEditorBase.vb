@@ -88,7 +88,8 @@ Public MustInherit Class SelectionEditorBase
     End Sub
 
     Public Overrides Sub NotifyMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If mEditing And e.LeftButton = Input.MouseButtonState.Released Then
+        If mEditing And e.LeftButton = Input.MouseButtonState.Released And e.RightButton = Input.MouseButtonState.Released Then
+            Cursor = OnCreateCursor()
             HandleMouseUp()
         End If
     End Sub

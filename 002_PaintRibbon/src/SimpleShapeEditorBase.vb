@@ -90,6 +90,8 @@ Public MustInherit Class SimpleShapeEditorBase
         Me.Cursor = CType(Me.FindResource("CursorPaintMouseDown"), TextBlock).Cursor
 
         mOrigin = e.GetPosition(Me)
+        ' Shift before the first move redraws at the press point, not at the last drag's end.
+        mLastPoint = mOrigin
 
         mShape = OnCreateShape()
 
@@ -122,7 +124,7 @@ Public MustInherit Class SimpleShapeEditorBase
     ''' Entering with the button already released commits a drag that ended outside the canvas.
     ''' </summary>
     Private Sub HandleMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
-        If e.LeftButton = Input.MouseButtonState.Released Then
+        If e.LeftButton = Input.MouseButtonState.Released And e.RightButton = Input.MouseButtonState.Released Then
             HandleMouseUp(e)
         End If
     End Sub

@@ -83,7 +83,7 @@ Partial Public Class StarEditor
     End Sub
     Private Sub HandleMouseEnter(ByVal e As System.Windows.Input.MouseEventArgs)
         ' Commits the star when the button was released outside the canvas.
-        If e.LeftButton = Input.MouseButtonState.Released Then
+        If e.LeftButton = Input.MouseButtonState.Released And e.RightButton = Input.MouseButtonState.Released Then
             HandleMouseUp(e)
         End If
     End Sub
