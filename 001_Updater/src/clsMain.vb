@@ -22,16 +22,16 @@ Public Class clsMain
 
     Public Shared Sub Main(ByVal Args As String())
         Dim appName As String, appVersion As String, Action As String
-        Dim IsAppRunning As Boolean = False
+        Dim IsFirstInstance As Boolean = False
         Arguments = Args
         '//   'Ensures that only one instance of the updater can be run
-        Dim mtxGate As New System.Threading.Mutex(True, "KanesUpdater", IsAppRunning)
+        Dim mtxGate As New System.Threading.Mutex(True, "KanesUpdater", IsFirstInstance)
         Try
-            If IsAppRunning = True Then
+            If IsFirstInstance = True Then
                 System.Windows.Forms.Application.EnableVisualStyles()
                 System.Windows.Forms.Application.SetCompatibleTextRenderingDefault(False)
                 '/////If no args are present, do not permit operation
-                If Args.Length = 0 Or Args.Length < 3 Then
+                If Args.Length < 3 Then
                     MsgBox("You must start the Sydeza updater from the application you wish to update.", MsgBoxStyle.Information, "Updating")
                     Application.Exit()
                     Exit Sub
@@ -41,15 +41,15 @@ Public Class clsMain
                 appName = Arguments(0).Replace("App:", "")
                 appVersion = Arguments(1).Replace("Ver:", "")
                 Action = Arguments(2).Replace("Act:", "")
-                Dim clsF As New clsMain(appName, appVersion, Action)
+                Dim updateRun As New clsMain(appName, appVersion, Action)
                 fDummy = New frmDummy
                 ' Blocks until Application.Exit is called, keeping the mutex held for the whole
                 ' run; a run that the constructor ended with an error has no loop to enter.
-                If clsF.Exc.Length = 0 Then Application.Run(fDummy)
+                If updateRun.Exc.Length = 0 Then Application.Run(fDummy)
                 mtxGate.ReleaseMutex()
             End If
         Finally
-            DirectCast(mtxGate, IDisposable).Dispose()
+            mtxGate.Dispose()
         End Try
     End Sub
 
