@@ -79,13 +79,12 @@ Public Class clsMain
     Private Sub ParseArguments()
         ' One temp file name serves every download in this run; each file is moved away before the
         ' next FileMode.Create overwrites it.
-        Dim Timer As String = clsTools.GetTimeStamp()
+        Dim TempFile As String = clsTools.GetTimeStamp()
         Dim Buffer As Byte()
-        Dim responceLength, DS As Long, DIF As Integer, countGet As Integer
-        Dim Check As String = "", actual As String
-        Dim startTime As Long = DateTime.Now.ToFileTime
-        Dim File As IO.FileStream
-        Dim tblr As DataRow = Nothing
+        Dim bytesRead As Integer
+        Dim expectedHash As String = "", actualHash As String
+        Dim readStrm As IO.FileStream
+        Dim row As DataRow = Nothing
         Dim ds1 As DataSet = Nothing
 
         Exc = ""
@@ -93,32 +92,27 @@ Public Class clsMain
 
             If mUPDAction = "DownloadProVersion" Then
                 If UPD.IsServiceReady Then
-                    Dim ProURL As String = ""
                     ' The update files sit beside the service endpoint: everything up to the last
                     ' slash of the service URL, plus "/updates/<app>/Pro/<app>.exe".
-                    ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/Pro/" & mAppName & ".exe"
-                    Dim webReq As HttpWebRequest = WebRequest.Create(ProURL)
+                    Dim fileURL As String = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/Pro/" & mAppName & ".exe"
+                    Dim webReq As HttpWebRequest = WebRequest.Create(fileURL)
                     Dim webResp As HttpWebResponse = webReq.GetResponse()
 
-                    Check = UPD.GetFileHash(mAppName, "Pro/" & mAppName & ".exe", True, "")
+                    expectedHash = UPD.GetFileHash(mAppName, "Pro/" & mAppName & ".exe", True, "")
 
-                    responceLength = webResp.ContentLength
-                    Dim fileStrm As New IO.FileStream(Timer, IO.FileMode.Create)
+                    Dim fileStrm As New IO.FileStream(TempFile, IO.FileMode.Create)
 
-                    DIF = 0
                     ' Reads 4096-byte chunks until Read returns 0; a chunk may be shorter, so only
-                    ' countGet bytes are written.
+                    ' bytesRead bytes are written.
                     Do
                         Buffer = New [Byte](4095) {}
 
-                        countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
-                        DS += countGet
-                        Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
-                        If countGet = 0 Then
+                        bytesRead = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                        If bytesRead = 0 Then
                             Exit Do
                         End If
 
-                        fileStrm.Write(Buffer, 0, countGet)
+                        fileStrm.Write(Buffer, 0, bytesRead)
                     Loop
                     webResp.GetResponseStream().Close()
 
@@ -126,19 +120,19 @@ Public Class clsMain
                     System.Threading.Thread.Sleep(1000)
 
                     Dim objSHA256 As New SHA256Managed
-                    Dim ByteValue() As Byte
+                    Dim hashBytes() As Byte
 
-                    File = IO.File.OpenRead(Timer)
-                    ByteValue = objSHA256.ComputeHash(File)
+                    readStrm = IO.File.OpenRead(TempFile)
+                    hashBytes = objSHA256.ComputeHash(readStrm)
                     ' BitConverter yields uppercase hex with dashes; after stripping them the
                     ' 64-character string must match the service hash exactly, as Equals is
                     ' case-sensitive.
-                    actual = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
-                    File.Close()
-                    If Check.Equals(actual) = False Then
+                    actualHash = BitConverter.ToString(hashBytes).Replace("-", String.Empty)
+                    readStrm.Close()
+                    If expectedHash.Equals(actualHash) = False Then
                         ' The temp file is deleted before throwing, so a bad download never
                         ' replaces the installed file.
-                        IO.File.Delete(Timer)
+                        IO.File.Delete(TempFile)
                         Throw New Exception("File is corrupt.")
                     End If
 
@@ -148,48 +142,39 @@ Public Class clsMain
                     System.Threading.Thread.Sleep(1000)
 
                     If IO.File.Exists(mAppName & ".exe") Then IO.File.Delete(mAppName & ".exe")
-                    IO.File.Move(Timer, mAppName & ".exe")
-
-                    startTime = DateTime.Now.ToFileTime
+                    IO.File.Move(TempFile, mAppName & ".exe")
 
                     If IO.File.Exists(IO.Path.Combine(mAppName & " Resources", "downloads.xsd")) Then
                         ds1 = New DataSet
                         ds1.ReadXml(IO.Path.Combine(mAppName & " Resources", "downloads.xsd"), XmlReadMode.ReadSchema)
                         tblRes = ds1.Tables("tblRes")
 
-                        For Each tblr In tblRes.Rows
-                            startTime += 1
-                            ProURL = ""
+                        For Each row In tblRes.Rows
                             ' Reloads name and version from the arguments stored by Main before
                             ' building each resource URL.
                             mAppName = Arguments(0).Replace("App:", "")
                             mAppVersion = Arguments(1).Replace("Ver:", "")
                             ' Resolved before downloading, so a rejected name throws before
                             ' anything is fetched or written.
-                            Dim resPath As String = ResourcePath(CStr(tblr("ResFile")))
-                            ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & tblr("ResFile")
+                            Dim resPath As String = ResourcePath(CStr(row("ResFile")))
+                            fileURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & row("ResFile")
 
-                            webReq = WebRequest.Create(ProURL)
+                            webReq = WebRequest.Create(fileURL)
                             webResp = webReq.GetResponse()
 
-                            Check = UPD.GetFileHash(mAppName, tblr("ResFile"), False, mAppVersion)
+                            expectedHash = UPD.GetFileHash(mAppName, row("ResFile"), False, mAppVersion)
 
-                            responceLength = webResp.ContentLength
-                            fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
+                            fileStrm = New IO.FileStream(TempFile, IO.FileMode.Create)
 
-                            DS = 0
-                            DIF = 0
                             Do
                                 Buffer = New [Byte](4095) {}
 
-                                countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
-                                DS += countGet
-                                Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
-                                If countGet = 0 Then
+                                bytesRead = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                                If bytesRead = 0 Then
                                     Exit Do
                                 End If
 
-                                fileStrm.Write(Buffer, 0, countGet)
+                                fileStrm.Write(Buffer, 0, bytesRead)
                             Loop
                             webResp.GetResponseStream().Close()
 
@@ -197,18 +182,18 @@ Public Class clsMain
                             System.Threading.Thread.Sleep(1000)
 
                             objSHA256 = New SHA256Managed
-                            File = IO.File.OpenRead(Timer)
-                            ByteValue = objSHA256.ComputeHash(File)
-                            actual = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
-                            File.Close()
-                            If Check.Equals(actual) = False Then
-                                IO.File.Delete(Timer)
+                            readStrm = IO.File.OpenRead(TempFile)
+                            hashBytes = objSHA256.ComputeHash(readStrm)
+                            actualHash = BitConverter.ToString(hashBytes).Replace("-", String.Empty)
+                            readStrm.Close()
+                            If expectedHash.Equals(actualHash) = False Then
+                                IO.File.Delete(TempFile)
                                 Throw New Exception("File is corrupt.")
                             End If
                             System.Threading.Thread.Sleep(1000)
 
                             If IO.File.Exists(resPath) Then IO.File.Delete(resPath)
-                            IO.File.Move(Timer, resPath)
+                            IO.File.Move(TempFile, resPath)
 
                         Next
                         ' Reached only if every row succeeded; an exception leaves downloads.xsd
@@ -262,34 +247,34 @@ Public Class clsMain
 
     '// Stops the primary app from running to replace its executable file.
     Private Sub FindAndStopProcess()
-        Dim searchAppName As String, appInstancePath As String, appToSearchFor As String
-        Dim oProc As Process, itm As Object
+        Dim processFileName As String, appInstancePath As String, updaterFolder As String
+        Dim oProc As Process, wmiProcess As Object
 
         clsTools.ErrMSG = ""
         Try
-            'First pause for aplitle bit in case the program was just closed....
+            'First pause for a little bit in case the program was just closed....
             System.Threading.Thread.Sleep(1000)
 
             '// In order to prevent attempts to update all the apps on the system same name,
             '// We will determine that the app is in the current path directory.
             '// Also, if the application is not present, cancel the search for it.
-            searchAppName = ""
-            appToSearchFor = Application.StartupPath
+            processFileName = ""
+            updaterFolder = Application.StartupPath
             appInstancePath = ""
             ' Nothing is stopped when the app's exe is absent from the current directory.
             If IsAppFilePresent() Then
                 'Go through each running process and see if it's the app
                 For Each oProc In Process.GetProcesses()
-                    searchAppName = oProc.ProcessName & ".exe"
+                    processFileName = oProc.ProcessName & ".exe"
                     ' Process names carry no extension, so ".exe" is appended before the
                     ' case-insensitive comparison.
-                    If LCase(searchAppName).Equals(LCase(mAppName & ".exe")) Then
+                    If LCase(processFileName).Equals(LCase(mAppName & ".exe")) Then
                         'Close the application from running
-                        For Each itm In GetObject("winmgmts:").ExecQuery("Select * from Win32_Process where ProcessId=" & oProc.Id)
-                            appInstancePath = IO.Path.GetDirectoryName(itm.executablepath)
+                        For Each wmiProcess In GetObject("winmgmts:").ExecQuery("Select * from Win32_Process where ProcessId=" & oProc.Id)
+                            appInstancePath = IO.Path.GetDirectoryName(wmiProcess.executablepath)
                             ' Only the instance started from the updater's own folder is killed;
                             ' copies elsewhere keep running.
-                            If LCase(appInstancePath).Equals(LCase(appToSearchFor)) Then
+                            If LCase(appInstancePath).Equals(LCase(updaterFolder)) Then
                                 oProc.Kill()
                                 Exit For
                             End If
@@ -313,8 +298,8 @@ Public Class clsMain
             ' Called from the worker thread; Invoke re-enters on the UI thread and blocks until
             ' the form is updated.
             If PROG.InvokeRequired Then
-                Dim x As New DoUpdateProgress(AddressOf UpdateProgress)
-                PROG.Invoke(x, New Object() {Percent})
+                Dim callback As New DoUpdateProgress(AddressOf UpdateProgress)
+                PROG.Invoke(callback, New Object() {Percent})
             Else
                 PROG.SetPercent(Percent)
             End If
@@ -323,17 +308,17 @@ Public Class clsMain
 
     '//Determine if the resources need updating or the application needs updating.
     Private Sub ShowUpdates()
-        Dim tbla As DataRow = Nothing
+        Dim row As DataRow = Nothing
         Dim ds1 As DataSet = Nothing
         Dim fi As IO.FileInfo = Nothing
         Dim itm As clsItem = Nothing
-        Dim iFor As Long = 0
+        Dim itemKey As Long = 0
         Dim fModTime As Long = 0
         Exc = ""
         Try
             ' Keys start at the current file time and grow by one per row, even skipped ones, so
             ' Collection keys stay unique; a repeated key would throw.
-            iFor = DateTime.Now.ToFileTime
+            itemKey = DateTime.Now.ToFileTime
             If File.Exists(IO.Path.Combine(mAppName & " Resources", "downloads.xsd")) Then
                 Items.Clear()
                 ds1 = New DataSet
@@ -342,33 +327,33 @@ Public Class clsMain
                 tblRes = ds1.Tables("tblRes")
 
                 '1.Parse App Data
-                For Each tbla In tblApp.Rows
-                    iFor += 1
-                    itm = New clsItem(True, tbla("Info"), tbla("Description"), mAppName, tbla("FileSize"))
-                    itm.Version = tbla("Version")
-                    itm.Tag = CStr(iFor)
+                For Each row In tblApp.Rows
+                    itemKey += 1
+                    itm = New clsItem(True, row("Info"), row("Description"), mAppName, row("FileSize"))
+                    itm.Version = row("Version")
+                    itm.Tag = CStr(itemKey)
                     Items.Add(itm, itm.Tag)
                 Next
 
                 '2.Parse Resource Data
-                For Each tbla In tblRes.Rows
-                    iFor += 1
-                    If IO.File.Exists(IO.Path.Combine(mAppName & " Resources", tbla("ResFile"))) Then
-                        fi = New IO.FileInfo(IO.Path.Combine(mAppName & " Resources", tbla("ResFile")))
+                For Each row In tblRes.Rows
+                    itemKey += 1
+                    If IO.File.Exists(IO.Path.Combine(mAppName & " Resources", row("ResFile"))) Then
+                        fi = New IO.FileInfo(IO.Path.Combine(mAppName & " Resources", row("ResFile")))
                         fModTime = fi.LastWriteTime.ToFileTime
                         ' Both values are FILETIME ticks of 100 ns; a resource is queued only when
                         ' the server copy is newer than the local write time, or when the file is
                         ' missing.
-                        If CLng(tbla("ModDate")) > fModTime Then
-                            itm = New clsItem(False, tbla("Info"), tbla("Description"), tbla("ResFile"), tbla("FileSize"))
-                            itm.ModDate = DateTime.FromFileTime(tbla("ModDate"))
-                            itm.Tag = CStr(iFor)
+                        If CLng(row("ModDate")) > fModTime Then
+                            itm = New clsItem(False, row("Info"), row("Description"), row("ResFile"), row("FileSize"))
+                            itm.ModDate = DateTime.FromFileTime(row("ModDate"))
+                            itm.Tag = CStr(itemKey)
                             Items.Add(itm, itm.Tag)
                         End If
                     Else
-                        itm = New clsItem(False, tbla("Info"), tbla("Description"), tbla("ResFile"), tbla("FileSize"))
-                        itm.ModDate = DateTime.FromFileTime(tbla("ModDate"))
-                        itm.Tag = CStr(iFor)
+                        itm = New clsItem(False, row("Info"), row("Description"), row("ResFile"), row("FileSize"))
+                        itm.ModDate = DateTime.FromFileTime(row("ModDate"))
+                        itm.Tag = CStr(itemKey)
                         Items.Add(itm, itm.Tag)
                     End If
                 Next
@@ -387,8 +372,8 @@ Public Class clsMain
     ''' </summary>
     Private Function GetPercent(ByVal Current As Integer, ByVal Total As Integer) As Integer
         Dim ret As Integer = 0
-        Dim dec1 As Decimal = 100D * Current / Total
-        ret = Convert.ToInt32(dec1)
+        Dim exactPercent As Decimal = 100D * Current / Total
+        ret = Convert.ToInt32(exactPercent)
         If ret > 100 Then ret = 100
         If ret < 0 Then ret = 0
         Return ret
@@ -399,8 +384,8 @@ Public Class clsMain
     ''' field.
     ''' </summary>
     Private Sub BGWUpdates_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BGWUpdates.DoWork
-        Dim Timer As String = clsTools.GetTimeStamp()
-        Dim Check As String = ""
+        Dim TempFile As String = clsTools.GetTimeStamp()
+        Dim expectedHash As String = ""
         Dim percent As Integer = 0, done As Integer = 0
         Dim Buffer As Byte()
         clsTools.ErrMSG = ""
@@ -415,36 +400,29 @@ Public Class clsMain
                     '/////////////////////////////////////////////////////////////////////
 
                     If itm.IsApp Then
-                        Dim ProURL As String, webReq As HttpWebRequest, webResp As HttpWebResponse
-                        Dim actual1 As String, objSHA256 As SHA256Managed, ByteValue() As Byte
-                        Dim File As IO.FileStream, responceLength, DS As Long, DIF, countGet As Integer
+                        Dim fileURL As String, webReq As HttpWebRequest, webResp As HttpWebResponse
+                        Dim actualHash As String, objSHA256 As SHA256Managed, hashBytes() As Byte
+                        Dim readStrm As IO.FileStream, bytesRead As Integer
                         Dim fileStrm As IO.FileStream
-                        ProURL = ""
-                        ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & mAppName & ".exe"
-                        webReq = WebRequest.Create(ProURL)
+                        fileURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & mAppName & ".exe"
+                        webReq = WebRequest.Create(fileURL)
                         webResp = webReq.GetResponse()
 
                         ' For the app, the hash is requested with the version inside the file path
                         ' and an empty version argument.
-                        Check = UPD.GetFileHash(mAppName, mAppVersion & "/" & mAppName & ".exe", True, "")
+                        expectedHash = UPD.GetFileHash(mAppName, mAppVersion & "/" & mAppName & ".exe", True, "")
 
-                        responceLength = webResp.ContentLength
+                        fileStrm = New IO.FileStream(TempFile, IO.FileMode.Create)
 
-                        fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
-
-                        DS = 0
-                        DIF = 0
                         Do
                             Buffer = New [Byte](4095) {}
 
-                            countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
-                            DS += countGet
-                            Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
-                            If countGet = 0 Then
+                            bytesRead = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                            If bytesRead = 0 Then
                                 Exit Do
                             End If
 
-                            fileStrm.Write(Buffer, 0, countGet)
+                            fileStrm.Write(Buffer, 0, bytesRead)
                         Loop
                         webResp.GetResponseStream().Close()
 
@@ -452,12 +430,12 @@ Public Class clsMain
                         System.Threading.Thread.Sleep(1000)
 
                         objSHA256 = New SHA256Managed
-                        File = IO.File.OpenRead(Timer)
-                        ByteValue = objSHA256.ComputeHash(File)
-                        actual1 = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
-                        File.Close()
-                        If Check.Equals(actual1) = False Then
-                            IO.File.Delete(Timer)
+                        readStrm = IO.File.OpenRead(TempFile)
+                        hashBytes = objSHA256.ComputeHash(readStrm)
+                        actualHash = BitConverter.ToString(hashBytes).Replace("-", String.Empty)
+                        readStrm.Close()
+                        If expectedHash.Equals(actualHash) = False Then
+                            IO.File.Delete(TempFile)
                             Throw New Exception("File is corrupt.")
                         End If
 
@@ -465,47 +443,39 @@ Public Class clsMain
                         System.Threading.Thread.Sleep(1000)
 
                         If IO.File.Exists(mAppName & ".exe") Then IO.File.Delete(mAppName & ".exe")
-                        IO.File.Move(Timer, mAppName & ".exe")
+                        IO.File.Move(TempFile, mAppName & ".exe")
 
                         ' Progress advances once per finished item, not per byte.
                         percent = GetPercent(done, Items.Count)
                         UpdateProgress(percent)
                     Else
                         Dim webReq As HttpWebRequest, webResp As HttpWebResponse
-                        Dim DS As Long, DIF As Integer, countGet As Integer
-                        Dim ProURL As String, objSHA256 As SHA256Managed
-                        Dim ByteValue() As Byte, ActualCheck As String
-                        Dim responceLength As Long, fileStrm As IO.FileStream
-                        Dim File As IO.FileStream
-                        ProURL = ""
+                        Dim fileURL As String, objSHA256 As SHA256Managed
+                        Dim hashBytes() As Byte, actualHash As String
+                        Dim fileStrm As IO.FileStream, bytesRead As Integer
+                        Dim readStrm As IO.FileStream
 
                         mAppName = Arguments(0).Replace("App:", "")
                         mAppVersion = Arguments(1).Replace("Ver:", "")
                         Dim resPath As String = ResourcePath(itm.Text)
-                        ProURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & itm.Text
+                        fileURL = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/")) & "/updates/" & mAppName & "/" & mAppVersion & "/" & itm.Text
 
-                        webReq = WebRequest.Create(ProURL)
+                        webReq = WebRequest.Create(fileURL)
                         webResp = webReq.GetResponse()
 
-                        Check = UPD.GetFileHash(mAppName, itm.Text, False, mAppVersion)
+                        expectedHash = UPD.GetFileHash(mAppName, itm.Text, False, mAppVersion)
 
-                        responceLength = webResp.ContentLength
+                        fileStrm = New IO.FileStream(TempFile, IO.FileMode.Create)
 
-                        fileStrm = New IO.FileStream(Timer, IO.FileMode.Create)
-
-                        DS = 0
-                        DIF = 0
                         Do
                             Buffer = New [Byte](4095) {}
 
-                            countGet = webResp.GetResponseStream().Read(Buffer, 0, 4096)
-                            DS += countGet
-                            Dim currentValue As Int16 = If(responceLength > 0, DS * 100 / responceLength, 0)
-                            If countGet = 0 Then
+                            bytesRead = webResp.GetResponseStream().Read(Buffer, 0, 4096)
+                            If bytesRead = 0 Then
                                 Exit Do
                             End If
 
-                            fileStrm.Write(Buffer, 0, countGet)
+                            fileStrm.Write(Buffer, 0, bytesRead)
                         Loop
                         webResp.GetResponseStream().Close()
 
@@ -513,18 +483,18 @@ Public Class clsMain
                         System.Threading.Thread.Sleep(1000)
 
                         objSHA256 = New SHA256Managed
-                        File = IO.File.OpenRead(Timer)
-                        ByteValue = objSHA256.ComputeHash(File)
-                        ActualCheck = BitConverter.ToString(ByteValue).Replace("-", String.Empty)
-                        File.Close()
-                        If Check.Equals(ActualCheck) = False Then
-                            IO.File.Delete(Timer)
+                        readStrm = IO.File.OpenRead(TempFile)
+                        hashBytes = objSHA256.ComputeHash(readStrm)
+                        actualHash = BitConverter.ToString(hashBytes).Replace("-", String.Empty)
+                        readStrm.Close()
+                        If expectedHash.Equals(actualHash) = False Then
+                            IO.File.Delete(TempFile)
                             Throw New Exception("File is corrupt.")
                         End If
                         System.Threading.Thread.Sleep(1000)
 
                         If IO.File.Exists(resPath) Then IO.File.Delete(resPath)
-                        IO.File.Move(Timer, resPath)
+                        IO.File.Move(TempFile, resPath)
 
                         percent = GetPercent(done, Items.Count)
                         UpdateProgress(percent)

@@ -16,7 +16,7 @@ Public Class UpdaterTests
 
     Public Sub New()
         PutProgram("updates/PaintRibbon/Free")
-        ' A large file before a small one: the byte count must start again for each download.
+        ' A large file before a small one: each download overwrites the temporary file anew.
         Put("updates/PaintRibbon/Free/a.dat", New String("A"c, 1000))
         Put("updates/PaintRibbon/Free/b.dat", "B")
         Put("updates/PaintRibbon/Free/c.dat", "C")
