@@ -8,7 +8,6 @@ Public Class ColorSelectorConverter
     ''' </summary>
     Public Function Convert(ByVal value() As Object, ByVal targetType As System.Type, ByVal parameter As Object, ByVal culture As System.Globalization.CultureInfo) As Object Implements IMultiValueConverter.Convert
         Dim is1stSelected As Boolean = CBool(value(0))
-        Dim is2ndSelected As Boolean = CBool(value(1))
 
         If is1stSelected Then
             Return 0

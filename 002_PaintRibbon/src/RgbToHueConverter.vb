@@ -40,9 +40,7 @@ Public Class RgbToHueConverter
 
         mHslColor.H = iValue
 
-        Dim oHslColor As HslColor
         Dim oColor As Color = HslColor.ToColor(mHslColor)
-        oHslColor = HslColor.FromColor(oColor)
 
         Return oColor
     End Function
