@@ -60,15 +60,15 @@ Public Class ColorSelectorWindow
 
         alphaSliderValue.Color = Color.FromArgb(255, c.R, c.G, c.B)
 
-        Dim hslF As HslColor
-        Dim lightnessVal As Double
+        Dim stopHsl As HslColor
+        Dim stopSaturation As Double
 
-        ' The 11 stops in saturationBrush get the middle argument 0, 0.1 … 1.0 (stop i gets i * 10
+        ' The 11 stops in saturationBrush get the saturation 0, 0.1 … 1.0 (stop i gets i * 10
         ' / 100) at the current hue and L. Adding stops to the XAML would push it past 1.0.
         For i = 0 To saturationBrush.GradientStops.Count - 1
-            lightnessVal = CDbl(i * 10) / 100
-            hslF = New HslColor(hsl.H, lightnessVal, hsl.L)
-            saturationBrush.GradientStops(i).Color = HslColor.ToColor(hslF)
+            stopSaturation = (i * 10) / 100
+            stopHsl = New HslColor(hsl.H, stopSaturation, hsl.L)
+            saturationBrush.GradientStops(i).Color = HslColor.ToColor(stopHsl)
         Next
     End Sub
 
