@@ -11,7 +11,7 @@ Imports System.Windows.Markup
 Public Class ColorSelectorWindow
 
     Private mEditing As Boolean
-    Private mIsShowingRGB As Boolean = False
+    Private mIsRgbHidden As Boolean = False
     Private mInitialized As Boolean = False
     Private Shared mDefaultColor As System.Windows.Media.Color = System.Windows.Media.Color.FromArgb(255, 0, 0, 0)
 
@@ -150,16 +150,15 @@ Public Class ColorSelectorWindow
     End Sub
 
     Public Sub ShowHideRgbPanel()
-        ' The flag means "the next call shows the panel". pnRGB is re-added as the last child, the
-        ' place the XAML gives it.
-        If mIsShowingRGB Then
+        ' pnRGB is re-added as the last child, the place the XAML gives it.
+        If mIsRgbHidden Then
             btnMoreOrLess.Content = "< Less"
             root.Children.Add(pnRGB)
         Else
             btnMoreOrLess.Content = "More >"
             root.Children.Remove(pnRGB)
         End If
-        mIsShowingRGB = Not mIsShowingRGB
+        mIsRgbHidden = Not mIsRgbHidden
     End Sub
 
     ''' <summary>
@@ -191,7 +190,7 @@ Public Class ColorSelectorWindow
     End Sub
 
     Public Sub ColorSelectorWindow_Loaded(sender As Object, e As Windows.RoutedEventArgs) Handles MyBase.Loaded
-        ' mIsShowingRGB starts False, so this first call removes pnRGB and the panel starts
+        ' mIsRgbHidden starts False, so this first call removes pnRGB and the panel starts
         ' hidden.
         ShowHideRgbPanel()
         ' This must be set before the next line so the initial check of the foreground swatch
