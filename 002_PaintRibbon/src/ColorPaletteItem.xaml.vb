@@ -26,8 +26,8 @@ Partial Public Class ColorPaletteItem
         Dim hsl As HslColor = HslColor.FromColor(e.NewValue)
 
         If hsl.L = 1 Then
-            mFillBrush = New SolidColorBrush(Colors.White)
-            mBorderBrush = New SolidColorBrush(Colors.Black)
+            mIdleBorderBrush = New SolidColorBrush(Colors.White)
+            mHoverBorderBrush = New SolidColorBrush(Colors.Black)
         End If
     End Sub
 
@@ -36,12 +36,12 @@ Partial Public Class ColorPaletteItem
         item.OnColorChanged(e)
     End Sub
 
-    Private mBorderBrush As SolidColorBrush = New SolidColorBrush(Colors.White)
+    Private mHoverBorderBrush As SolidColorBrush = New SolidColorBrush(Colors.White)
 
     ''' <summary>
     ''' Left as Nothing, so assigning it to Stroke removes the outline.
     ''' </summary>
-    Private mFillBrush As SolidColorBrush
+    Private mIdleBorderBrush As SolidColorBrush
 
     Public Sub New()
         InitializeComponent()
@@ -51,18 +51,18 @@ Partial Public Class ColorPaletteItem
     ''' Handled is left unset so the palette's item_MouseDown still receives the click.
     ''' </summary>
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Input.MouseButtonEventArgs)
-        colorRect.Stroke = mFillBrush
+        colorRect.Stroke = mIdleBorderBrush
     End Sub
 
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Input.MouseButtonEventArgs)
-        colorRect.Stroke = mBorderBrush
+        colorRect.Stroke = mHoverBorderBrush
     End Sub
 
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Input.MouseEventArgs)
-        colorRect.Stroke = mBorderBrush
+        colorRect.Stroke = mHoverBorderBrush
     End Sub
 
     Protected Overrides Sub OnMouseLeave(ByVal e As System.Windows.Input.MouseEventArgs)
-        colorRect.Stroke = mFillBrush
+        colorRect.Stroke = mIdleBorderBrush
     End Sub
 End Class
