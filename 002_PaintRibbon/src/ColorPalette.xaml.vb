@@ -80,15 +80,14 @@ Partial Public Class ColorPalette
         Me.root.Children.Add(item)
 
         ' The counter runs 0 to 13 inclusive, so fourteen hues 25.71 degrees apart cover 0 to
-        ' 334.3 and never repeat red at 360. The step divides by the literal 14, so it must change
-        ' together with ITEMS_PER_ROW.
+        ' 334.3 and never repeat red at 360.
         For i As Double = 0 To ITEMS_PER_ROW - 1
             item = New ColorPaletteItem
             item.Width = RECT_SIZE
             item.Height = RECT_SIZE
             AddHandler item.MouseDown, AddressOf item_MouseDown
 
-            Dim hue As Double = i * (360 / 14)
+            Dim hue As Double = i * (360 / ITEMS_PER_ROW)
             Dim hsl As New HslColor(hue, 1, 0.5)
 
             item.Color = HslColor.ToColor(hsl)
@@ -116,7 +115,7 @@ Partial Public Class ColorPalette
             item.Height = RECT_SIZE
             AddHandler item.MouseDown, AddressOf item_MouseDown
 
-            Dim hue As Double = i * (360 / 14)
+            Dim hue As Double = i * (360 / ITEMS_PER_ROW)
             Dim hsl As New HslColor(hue, 1, 0.25)
 
             item.Color = HslColor.ToColor(hsl)
@@ -143,7 +142,7 @@ Partial Public Class ColorPalette
             item.Height = RECT_SIZE
             AddHandler item.MouseDown, AddressOf item_MouseDown
 
-            Dim hue As Double = i * (360 / 14)
+            Dim hue As Double = i * (360 / ITEMS_PER_ROW)
             Dim hsl As New HslColor(hue, 0.5, 0.5)
 
             item.Color = HslColor.ToColor(hsl)
@@ -170,7 +169,7 @@ Partial Public Class ColorPalette
             item.Height = RECT_SIZE
             AddHandler item.MouseDown, AddressOf item_MouseDown
 
-            Dim hue As Double = i * (360 / 14)
+            Dim hue As Double = i * (360 / ITEMS_PER_ROW)
             Dim hsl As New HslColor(hue, 0.5, 0.25)
 
             item.Color = HslColor.ToColor(hsl)
@@ -205,7 +204,7 @@ Partial Public Class ColorPalette
             item.Height = RECT_SIZE
             AddHandler item.MouseDown, AddressOf item_MouseDown
 
-            Dim hue As Double = i * (360 / 14)
+            Dim hue As Double = i * (360 / ITEMS_PER_ROW)
             Dim hsl As New HslColor(hue, 1, 0.5)
 
             alphaColor = HslColor.ToColor(hsl)
@@ -241,7 +240,7 @@ Partial Public Class ColorPalette
             item.Height = RECT_SIZE
             AddHandler item.MouseDown, AddressOf item_MouseDown
 
-            Dim hue As Double = i * (360 / 14)
+            Dim hue As Double = i * (360 / ITEMS_PER_ROW)
             Dim hsl As New HslColor(hue, 1, 0.25)
 
             Dim tempColor As Color = HslColor.ToColor(hsl)
