@@ -73,8 +73,8 @@ Public Class ColorSelectorWindow
     End Sub
 
     Private Shared Sub CurrentColorPropertyChanged(ByVal target As DependencyObject, ByVal e As DependencyPropertyChangedEventArgs)
-        Dim [me] As ColorSelectorWindow = DirectCast(target, ColorSelectorWindow)
-        [me].OnCurrentColorChanged(e)
+        Dim selectorWindow As ColorSelectorWindow = DirectCast(target, ColorSelectorWindow)
+        selectorWindow.OnCurrentColorChanged(e)
     End Sub
 
     Public Sub btnMoreOrLess_Click(sender As Object, e As RoutedEventArgs)

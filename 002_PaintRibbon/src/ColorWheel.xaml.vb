@@ -110,7 +110,7 @@ Partial Public Class ColorWheel
 
         Dim hsl As HslColor = New HslColor
         Dim hue As Double = 0
-        Dim [step] As Double = 0.1
+        Dim hueStep As Double = 0.1
         Dim radians As Double = 0
 
         While (hue < 360)
@@ -128,7 +128,7 @@ Partial Public Class ColorWheel
                 ' Data is row-major: index = y × Width + x.
                 mLayer.Data(CInt(y) * mLayer.Width + CInt(x)) = PaintUtilities.ConvertFromRGBToPixel(PaintRibbon.HslColor.ToColor(hsl))
             Next
-            hue += [step]
+            hue += hueStep
         End While
         mLayer.Invalidate(0, 0, wheelWidth, wheelHeight)
         imgWheel.Source = mLayer.Image
