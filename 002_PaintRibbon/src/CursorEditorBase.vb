@@ -14,8 +14,6 @@ Partial Public MustInherit Class CursorEditorBase
     Protected mEditing As Boolean
     Protected mOrigin As Point
     Protected mOld As Point
-    Protected mOldWidth As Double
-    Protected mOldHeight As Double
     Protected mShape As FrameworkElement
 #Region " Constructors "
     Protected Sub New()
@@ -60,18 +58,16 @@ Partial Public MustInherit Class CursorEditorBase
         End If
         UIModel.CurrentSelector = selection
         mShape = OnCreateSelection(selection)
-        mOldWidth = mShape.Width
-        mOldHeight = mShape.Height
         MyBase.Children.Add(mShape)
         ' The shape must already be in Children, since GetAdornerLayer searches upward from it in
         ' the visual tree.
-        Dim adndorLayer As AdornerLayer = System.Windows.Documents.AdornerLayer.GetAdornerLayer(mShape)
+        Dim adornerLayer As AdornerLayer = System.Windows.Documents.AdornerLayer.GetAdornerLayer(mShape)
         Dim adorner As New SelectionAdorner(mShape)
-        adndorLayer.Add(adorner)
-        AddHandler adorner.DragCompleted, AddressOf Me.adorner_CroppedChanged
+        adornerLayer.Add(adorner)
+        AddHandler adorner.DragCompleted, AddressOf Me.adorner_DragCompleted
 
-        AddHandler mShape.MouseDown, AddressOf Me.image_MouseDown
-        AddHandler mShape.MouseUp, AddressOf Me.image_MouseUp
+        AddHandler mShape.MouseDown, AddressOf Me.shape_MouseDown
+        AddHandler mShape.MouseUp, AddressOf Me.shape_MouseUp
         UpdateSelection()
     End Sub
     ''' <summary>
@@ -85,13 +81,13 @@ Partial Public MustInherit Class CursorEditorBase
         Canvas.SetTop(mShape, 0)
         MyBase.Children.Add(mShape)
 
-        Dim adndorLayer As AdornerLayer = System.Windows.Documents.AdornerLayer.GetAdornerLayer(mShape)
+        Dim adornerLayer As AdornerLayer = System.Windows.Documents.AdornerLayer.GetAdornerLayer(mShape)
         Dim adorner As New SelectionAdorner(mShape)
-        adndorLayer.Add(adorner)
-        AddHandler adorner.DragCompleted, AddressOf Me.adorner_CroppedChanged
+        adornerLayer.Add(adorner)
+        AddHandler adorner.DragCompleted, AddressOf Me.adorner_DragCompleted
 
-        AddHandler mShape.MouseDown, AddressOf Me.image_MouseDown
-        AddHandler mShape.MouseUp, AddressOf Me.image_MouseUp
+        AddHandler mShape.MouseDown, AddressOf Me.shape_MouseDown
+        AddHandler mShape.MouseUp, AddressOf Me.shape_MouseUp
     End Sub
     ''' <summary>
     ''' Copies the shape into the selector, clipped to the layer. A shape at X -10, width 50 gives X
@@ -103,10 +99,6 @@ Partial Public MustInherit Class CursorEditorBase
         Dim newY As Double = Canvas.GetTop(mShape)
         Dim newWidth As Double = mShape.Width
         Dim newHeight As Double = mShape.Height
-        Dim oldX As Double = Canvas.GetLeft(mShape)
-        Dim oldY As Double = Canvas.GetTop(mShape)
-        Dim oldWidth As Double = mShape.Width
-        Dim oldHeight As Double = mShape.Height
         UIModel.CurrentSelector.X = newX
         UIModel.CurrentSelector.Y = newY
         UIModel.CurrentSelector.Width = newWidth
@@ -114,9 +106,6 @@ Partial Public MustInherit Class CursorEditorBase
         If newX < 0 Then
             UIModel.CurrentSelector.Width = mShape.Width + newX
             UIModel.CurrentSelector.X = 0
-            oldX = newX
-        Else
-            oldX = 0
         End If
         If newX + newWidth > Me.Layer.Width Then
             UIModel.CurrentSelector.Width = Me.Layer.Width - UIModel.CurrentSelector.X
@@ -125,9 +114,6 @@ Partial Public MustInherit Class CursorEditorBase
 
             UIModel.CurrentSelector.Height = mShape.Height + newY
             UIModel.CurrentSelector.Y = 0
-            oldY = newY
-        Else
-            oldY = 0
         End If
         If newY + newHeight > Me.Layer.Height Then
             UIModel.CurrentSelector.Height = Me.Layer.Height - UIModel.CurrentSelector.Y
@@ -154,7 +140,7 @@ Partial Public MustInherit Class CursorEditorBase
         End If
     End Sub
     ''' <summary>
-    ''' Ends a drag without updating the selector; image_MouseUp does both.
+    ''' Ends a drag without updating the selector; shape_MouseUp does both.
     ''' </summary>
     Protected Overrides Sub OnMouseUp(ByVal e As System.Windows.Input.MouseButtonEventArgs)
         mEditing = False
@@ -162,16 +148,16 @@ Partial Public MustInherit Class CursorEditorBase
     ''' <summary>
     ''' Starts a drag of the shape from the pointer's position.
     ''' </summary>
-    Public Sub image_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Public Sub shape_MouseDown(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         mEditing = True
         mOrigin = e.GetPosition(Me)
         mOld = New Point(Canvas.GetLeft(mShape), Canvas.GetTop(mShape))
     End Sub
-    Public Sub image_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
+    Public Sub shape_MouseUp(ByVal sender As System.Object, ByVal e As System.Windows.Input.MouseButtonEventArgs)
         mEditing = False
         UpdateSelection()
     End Sub
-    Private Sub adorner_CroppedChanged(ByVal sender As Object, ByVal e As EventArgs)
+    Private Sub adorner_DragCompleted(ByVal sender As Object, ByVal e As EventArgs)
         If UIModel.CurrentSelector Is Nothing Then Return
         UpdateSelection()
     End Sub

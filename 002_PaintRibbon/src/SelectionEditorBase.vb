@@ -31,7 +31,7 @@ Public MustInherit Class SelectionEditorBase
     ''' Clicking the marquee makes the selection and switches to the black cursor, which lifts the
     ''' pixels.
     ''' </summary>
-    Private Sub img_MouseDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
+    Private Sub shape_MouseDown(ByVal sender As Object, ByVal e As MouseButtonEventArgs)
         Dim selection As SelectionBase = OnCreateSelection(mShape)
 
         If selection IsNot Nothing Then
@@ -75,7 +75,7 @@ Public MustInherit Class SelectionEditorBase
         mShape.Height = 0
 
         ' Clicking the marquee later turns it into a lifted selection.
-        AddHandler mShape.MouseDown, AddressOf img_MouseDown
+        AddHandler mShape.MouseDown, AddressOf shape_MouseDown
 
         Children.Add(mShape)
     End Sub
