@@ -16,7 +16,7 @@ Public Class CanvasAdorner
     Dim mRightThumb As Thumb
     Dim mBottomThumb As Thumb
     Dim mBottomRightThumb As Thumb
-    Dim mSelection As Rectangle
+    Dim mPreview As Rectangle
     Dim mVisualChildren As VisualCollection
     Dim mCroppedSize As Size
     Dim mStartSize As Size
@@ -36,7 +36,7 @@ Public Class CanvasAdorner
 
 
     Private Sub HandleDragCompleted(ByVal sender As Object, ByVal e As DragCompletedEventArgs)
-        mSelection.Visibility = Visibility.Hidden
+        mPreview.Visibility = Visibility.Hidden
         RaiseEvent DragCompleted(Me, EventArgs.Empty)
     End Sub
 
@@ -46,7 +46,7 @@ Public Class CanvasAdorner
     Private Sub HandleDragStarted(ByVal sender As Object, ByVal e As DragStartedEventArgs)
         mStartSize = Me.AdornedElement.RenderSize
         SetPreview(mStartSize)
-        mSelection.Visibility = Visibility.Visible
+        mPreview.Visibility = Visibility.Visible
     End Sub
 
     ''' <summary>
@@ -62,21 +62,19 @@ Public Class CanvasAdorner
 
     Private Sub SetPreview(ByVal size As Size)
         CroppedSize = size
-        mSelection.Width = size.Width
-        mSelection.Height = size.Height
+        mPreview.Width = size.Width
+        mPreview.Height = size.Height
     End Sub
 
     ' Layout the corner thumb when the object is arranged.
     Protected Overrides Function ArrangeOverride(ByVal finalSize As System.Windows.Size) As System.Windows.Size
         Dim adornedWidth As Double = Me.AdornedElement.DesiredSize.Width
         Dim adornedHeight As Double = Me.AdornedElement.DesiredSize.Height
-        Dim ThumbWidth As Double = Me.DesiredSize.Width
-        Dim ThumbHeight As Double = Me.DesiredSize.Height
 
         ' Each thumb straddles its edge: x = width - thumbWidth / 2 centres the right thumb on the
         ' right edge, so 400 wide with a 6 wide thumb gives x = 397. Its top edge sits at half the
         ' element's height.
-        Dim adornerRect As Rect = New Rect(adornedWidth - mRightThumb.Width / 2, _
+        Dim rightRect As Rect = New Rect(adornedWidth - mRightThumb.Width / 2, _
                                            adornedHeight / 2, _
                                            mRightThumb.Width, _
                                            mRightThumb.Height)
@@ -92,10 +90,10 @@ Public Class CanvasAdorner
                                            mBottomRightThumb.Width, _
                                            mBottomRightThumb.Height)
 
-        mRightThumb.Arrange(adornerRect)
+        mRightThumb.Arrange(rightRect)
         mBottomThumb.Arrange(bottomRect)
         mBottomRightThumb.Arrange(bottomRightRect)
-        mSelection.Arrange(New Rect(mCroppedSize))
+        mPreview.Arrange(New Rect(mCroppedSize))
 
         ' Return the final size.
         Return finalSize
@@ -122,18 +120,18 @@ Public Class CanvasAdorner
         mVisualChildren.Add(cornerThumb)
     End Sub
 
-    Private Sub BuildSelection()
-        If Not (mSelection Is Nothing) Then Return
+    Private Sub BuildPreview()
+        If Not (mPreview Is Nothing) Then Return
         ' The adorned element must be a FrameworkElement; otherwise Element is Nothing and reading
         ' its Width throws.
         Dim Element As FrameworkElement = TryCast(Me.AdornedElement, FrameworkElement)
-        mSelection = New Rectangle()
-        mSelection.Width = Element.Width
-        mSelection.Height = Element.Height
-        mSelection.Fill = New SolidColorBrush(Colors.PowderBlue)
-        mSelection.Stroke = New SolidColorBrush(Colors.Black)
-        mSelection.Opacity = 0.4
-        mVisualChildren.Add(mSelection)
+        mPreview = New Rectangle()
+        mPreview.Width = Element.Width
+        mPreview.Height = Element.Height
+        mPreview.Fill = New SolidColorBrush(Colors.PowderBlue)
+        mPreview.Stroke = New SolidColorBrush(Colors.Black)
+        mPreview.Opacity = 0.4
+        mVisualChildren.Add(mPreview)
     End Sub
 
     ' Helper to force the element to a specific size.
@@ -172,8 +170,8 @@ Public Class CanvasAdorner
     Public Sub New(ByVal adornedElement As UIElement)
         MyBase.New(adornedElement)
         mVisualChildren = New VisualCollection(Me)
-        BuildSelection()
-        mSelection.Visibility = Visibility.Hidden
+        BuildPreview()
+        mPreview.Visibility = Visibility.Hidden
         BuildAdornerCorner(mRightThumb, Cursors.SizeWE)
         BuildAdornerCorner(mBottomThumb, Cursors.SizeNS)
         BuildAdornerCorner(mBottomRightThumb, Cursors.SizeNWSE)

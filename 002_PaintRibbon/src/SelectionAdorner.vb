@@ -44,8 +44,6 @@ Public Class SelectionAdorner
 
         If adornedElement Is Nothing OrElse thumb Is Nothing Then Return
 
-        Dim parentElement As FrameworkElement = TryCast(adornedElement.Parent, FrameworkElement)
-
         ' Ensure that the Width and Height are properly initialized after the resize.
         EnforceSize(adornedElement)
 
@@ -57,13 +55,13 @@ Public Class SelectionAdorner
         Dim newWidth As Double = Math.Max(adornedElement.Width - args.HorizontalChange, thumb.DesiredSize.Width)
         ' Canvas.GetLeft returns NaN if Left was never set, which would make the new Left NaN as
         ' well.
-        Dim left__1 As Double = Canvas.GetLeft(adornedElement)
+        Dim left As Double = Canvas.GetLeft(adornedElement)
         ' Width is assigned only after oldWidth and Left have been read, because both feed the
         ' Left correction below.
         adornedElement.Width = newWidth
         ' Width 100 at Left 50, dragged 10 to the right, gives width 90 and Left 60. The right
         ' edge stays at 150. When the clamp applies, Left moves only by the width actually lost.
-        Canvas.SetLeft(adornedElement, left__1 - (newWidth - oldWidth))
+        Canvas.SetLeft(adornedElement, left - (newWidth - oldWidth))
     End Sub
 
     ' Adjust the width if the thumb that was dragged is on the right.
@@ -77,8 +75,6 @@ Public Class SelectionAdorner
         Dim thumb As Thumb = TryCast(sender, Thumb)
 
         If adornedElement Is Nothing OrElse thumb Is Nothing Then Return
-
-        Dim parentElement As FrameworkElement = TryCast(adornedElement.Parent, FrameworkElement)
 
         ' Ensure that the Width and Height are properly initialized after the resize.
         EnforceSize(adornedElement)
@@ -99,8 +95,6 @@ Public Class SelectionAdorner
 
         If adornedElement Is Nothing OrElse thumb Is Nothing Then Return
 
-        Dim parentElement As FrameworkElement = TryCast(adornedElement.Parent, FrameworkElement)
-
         ' Ensure that the Width and Height are properly initialized after the resize.
         EnforceSize(adornedElement)
 
@@ -111,11 +105,11 @@ Public Class SelectionAdorner
         ' at 100.
         Dim newHeight As Double = Math.Max(adornedElement.Height - args.VerticalChange, thumb.DesiredSize.Height)
 
-        Dim top__1 As Double = Canvas.GetTop(adornedElement)
+        Dim top As Double = Canvas.GetTop(adornedElement)
         adornedElement.Height = newHeight
         ' The Top correction uses the clamped height, so at the minimum size the bottom edge still
         ' stays put.
-        Canvas.SetTop(adornedElement, top__1 - (newHeight - oldHeight))
+        Canvas.SetTop(adornedElement, top - (newHeight - oldHeight))
     End Sub
 
     ' Adjust the height if the thumb that was dragged is on the bottom.
@@ -162,16 +156,16 @@ Public Class SelectionAdorner
         ' one.
         Dim oldWidth As Double = adornedElement.Width
         newWidth = Math.Max(adornedElement.Width - args.HorizontalChange, thumb.DesiredSize.Width)
-        Dim left__1 As Double = Canvas.GetLeft(adornedElement)
+        Dim left As Double = Canvas.GetLeft(adornedElement)
         adornedElement.Width = newWidth
-        Canvas.SetLeft(adornedElement, left__1 - (newWidth - oldWidth))
+        Canvas.SetLeft(adornedElement, left - (newWidth - oldWidth))
 
         Dim oldHeight As Double = adornedElement.Height
         newHeight = Math.Max(adornedElement.Height - args.VerticalChange, thumb.DesiredSize.Height)
 
-        Dim top__1 As Double = Canvas.GetTop(adornedElement)
+        Dim top As Double = Canvas.GetTop(adornedElement)
         adornedElement.Height = newHeight
-        Canvas.SetTop(adornedElement, top__1 - (newHeight - oldHeight))
+        Canvas.SetTop(adornedElement, top - (newHeight - oldHeight))
 
     End Sub
 
@@ -187,8 +181,6 @@ Public Class SelectionAdorner
 
         If adornedElement Is Nothing OrElse thumb Is Nothing Then Return
 
-        Dim parentElement As FrameworkElement = TryCast(adornedElement.Parent, FrameworkElement)
-
         ' Ensure that the Width and Height are properly initialized after the resize.
         EnforceSize(adornedElement)
 
@@ -202,9 +194,9 @@ Public Class SelectionAdorner
         Dim oldHeight As Double = adornedElement.Height
         newHeight = Math.Max(adornedElement.Height - args.VerticalChange, thumb.DesiredSize.Height)
 
-        Dim top__1 As Double = Canvas.GetTop(adornedElement)
+        Dim top As Double = Canvas.GetTop(adornedElement)
         adornedElement.Height = newHeight
-        Canvas.SetTop(adornedElement, top__1 - (newHeight - oldHeight))
+        Canvas.SetTop(adornedElement, top - (newHeight - oldHeight))
 
 
     End Sub
@@ -235,9 +227,9 @@ Public Class SelectionAdorner
         Dim oldWidth As Double = adornedElement.Width
         newWidth = Math.Max(adornedElement.Width - args.HorizontalChange, thumb.DesiredSize.Width)
 
-        Dim left__1 As Double = Canvas.GetLeft(adornedElement)
+        Dim left As Double = Canvas.GetLeft(adornedElement)
         adornedElement.Width = newWidth
-        Canvas.SetLeft(adornedElement, left__1 - (newWidth - oldWidth))
+        Canvas.SetLeft(adornedElement, left - (newWidth - oldWidth))
 
     End Sub
 
@@ -253,8 +245,6 @@ Public Class SelectionAdorner
         Dim thumb As Thumb = TryCast(sender, Thumb)
 
         If adornedElement Is Nothing OrElse thumb Is Nothing Then Return
-
-        Dim parentElement As FrameworkElement = TryCast(adornedElement.Parent, FrameworkElement)
 
         ' Ensure that the Width and Height are properly initialized after the resize.
         EnforceSize(adornedElement)
@@ -277,34 +267,34 @@ Public Class SelectionAdorner
     Protected Overrides Function ArrangeOverride(ByVal finalSize As System.Windows.Size) As System.Windows.Size
         Dim adornedWidth As Double = Me.AdornedElement.DesiredSize.Width
         Dim adornedHeight As Double = Me.AdornedElement.DesiredSize.Height
-        ' ThumbWidth and ThumbHeight come from the adorner's own DesiredSize, not from a thumb's
+        ' slotWidth and slotHeight come from the adorner's own DesiredSize, not from a thumb's
         ' size.
-        Dim ThumbWidth As Double = Me.DesiredSize.Width
-        Dim ThumbHeight As Double = Me.DesiredSize.Height
+        Dim slotWidth As Double = Me.DesiredSize.Width
+        Dim slotHeight As Double = Me.DesiredSize.Height
 
-        Dim adornerRect As Rect = New Rect(-ThumbWidth / 2, adornedHeight - ThumbHeight, ThumbWidth, ThumbHeight)
-        Dim bottomRect As Rect = New Rect(adornedWidth - ThumbWidth / 2, adornedHeight - ThumbHeight, ThumbWidth, ThumbHeight)
-        Dim rightRect As Rect = New Rect(adornedWidth - ThumbWidth, -ThumbHeight / 2, ThumbWidth, ThumbHeight)
-        Dim bottomRightRect As Rect = New Rect(adornedWidth - ThumbWidth, adornedHeight - ThumbHeight / 2, ThumbWidth, ThumbHeight)
+        Dim leftRect As Rect = New Rect(-slotWidth / 2, adornedHeight - slotHeight, slotWidth, slotHeight)
+        Dim rightRect As Rect = New Rect(adornedWidth - slotWidth / 2, adornedHeight - slotHeight, slotWidth, slotHeight)
+        Dim topRect As Rect = New Rect(adornedWidth - slotWidth, -slotHeight / 2, slotWidth, slotHeight)
+        Dim bottomRect As Rect = New Rect(adornedWidth - slotWidth, adornedHeight - slotHeight / 2, slotWidth, slotHeight)
         ' The corner rectangles are centred on the element's corners. The top-left one starts at
         ' minus half a thumb on each axis, and the others are offset by the element's width or
         ' height.
-        Dim topLeftRect As Rect = New Rect(-ThumbWidth / 2, -ThumbHeight / 2, ThumbWidth, ThumbHeight)
-        Dim topRightRect As Rect = New Rect(adornedWidth - ThumbWidth / 2, -ThumbHeight / 2, ThumbWidth, ThumbHeight)
-        Dim bottomLeftRect As Rect = New Rect(-ThumbWidth / 2, adornedHeight - ThumbHeight / 2, ThumbWidth, ThumbHeight)
-        Dim bottomRightThumbRect As Rect = New Rect(adornedWidth - ThumbWidth / 2, adornedHeight - ThumbHeight / 2, ThumbWidth, ThumbHeight)
+        Dim topLeftRect As Rect = New Rect(-slotWidth / 2, -slotHeight / 2, slotWidth, slotHeight)
+        Dim topRightRect As Rect = New Rect(adornedWidth - slotWidth / 2, -slotHeight / 2, slotWidth, slotHeight)
+        Dim bottomLeftRect As Rect = New Rect(-slotWidth / 2, adornedHeight - slotHeight / 2, slotWidth, slotHeight)
+        Dim bottomRightRect As Rect = New Rect(adornedWidth - slotWidth / 2, adornedHeight - slotHeight / 2, slotWidth, slotHeight)
 
         ' Every thumb must be arranged here; a thumb that is not arranged gets no layout slot and
         ' is not shown.
-        mLeftThumb.Arrange(adornerRect)
-        mRightThumb.Arrange(bottomRect)
-        mTopThumb.Arrange(rightRect)
-        mBottomThumb.Arrange(bottomRightRect)
+        mLeftThumb.Arrange(leftRect)
+        mRightThumb.Arrange(rightRect)
+        mTopThumb.Arrange(topRect)
+        mBottomThumb.Arrange(bottomRect)
 
         mTopLeftThumb.Arrange(topLeftRect)
         mTopRightThumb.Arrange(topRightRect)
         mBottomLeftThumb.Arrange(bottomLeftRect)
-        mBottomRightThumb.Arrange(bottomRightThumbRect)
+        mBottomRightThumb.Arrange(bottomRightRect)
 
         ' Return the final size.
         Return finalSize
