@@ -118,20 +118,16 @@ Public Class Arrow2Editor
             Dim ptY As Double = pt.Y
             Dim cX As Double = mCenter.X
             Dim cY As Double = mCenter.Y
-            Dim thickRatio As Double
+            Dim shaftRatio As Double
             Dim dist As Double = Math.Sqrt((ptX - cX) * (ptX - cX) + (ptY - cY) * (ptY - cY))
             Dim startX As Double = cX
             Dim startY As Double = cY
             Dim endX As Double = ptX
             Dim endY As Double = ptY
             ' The shaft runs 80% of the length; the last 20% is the head.
-            thickRatio = 0.8
-            startX = cX
-            startY = cY
+            shaftRatio = 0.8
             mAlpha = Math.Atan2((ptY - cY), (ptX - cX))
 
-            endX = dist * Math.Cos(mAlpha)
-            endY = dist * Math.Sin(mAlpha)
             ' Atan2 gives radians; RotateTransform takes degrees.
             mAlpha = (mAlpha / (Math.PI)) * 180
             endY = startY
@@ -140,7 +136,7 @@ Public Class Arrow2Editor
             ' (140,82), (150,100), (140,118), (140,106), (100,106); rotating 90 degrees about the
             ' centre puts the tip at (100,150).
             mShape.Points(0) = New Point(startX, startY - mThickness)
-            mShape.Points(1) = New Point(startX + (dist * thickRatio), startY - mThickness)
+            mShape.Points(1) = New Point(startX + (dist * shaftRatio), startY - mThickness)
             mShape.Points(2) = New Point(mShape.Points(1).X, mShape.Points(1).Y - (mThickness * 2))
             mShape.Points(3) = New Point(endX, endY)
             mShape.Points(4) = New Point(mShape.Points(1).X, mShape.Points(1).Y + (mThickness * 4))

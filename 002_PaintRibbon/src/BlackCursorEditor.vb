@@ -40,7 +40,6 @@ Public Class BlackCursorEditor
         Dim bounds As Int32Rect = New Int32Rect(x, y, w, h)
         Dim img As Image = New Image
 
-        img = New Image
         img.Stretch = Stretch.Fill
 
         Canvas.SetLeft(img, x)

@@ -73,7 +73,6 @@ Public Class MagicWandEditor
         h = bounds.Height - y0 + 1
         dataSize = w * h * mVirtualLayer.BytesPerPixel
         data = New Integer(dataSize - 1) {}
-        n = 0
 
         For y1 = y0 To y0 + h - 1
             For x1 = x0 To x0 + w - 1

@@ -38,8 +38,6 @@ Public Class MagnifierEditor
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Input.MouseButtonEventArgs)
         mOrigin = e.GetPosition(Me)
 
-        Dim w As Window = Application.Current.MainWindow
-
         ' The click is taken as a percentage of the layer before scaling: x 300 on a 600-wide
         ' layer gives 50.
         Dim x As Double = mOrigin.X / Layer.Width * 100

@@ -27,7 +27,6 @@ Public Class PanEditor
     Protected Overrides Sub OnMouseMove(ByVal e As System.Windows.Input.MouseEventArgs)
         If mEditing Then
             Dim position As Point = e.GetPosition(Me)
-            Dim scale As Double = mDrawingBoard.Scale
             ' The distance dragged from the press point is passed as the scroll offset.
             Dim x As Double = position.X - mOrigin.X
             Dim y As Double = position.Y - mOrigin.Y

@@ -21,7 +21,6 @@ Public Class QueueLinearFloodFiller
     Public Overrides Sub FloodFill(ByVal x As Integer, ByVal y As Integer)
         Dim aboveRow As Integer
         Dim belowRow As Integer
-        Dim currentPixelPosition As Integer
         Dim currentPixelCheckedPosition As Integer
 
         ' The queue is sized from half the summed sides times five, so 640 x 480 gives 2800. A
@@ -42,9 +41,6 @@ Public Class QueueLinearFloodFiller
             ' again.
             aboveRow = If((aboveRow < 0), 0, aboveRow)
             belowRow = If((belowRow >= mBitmapHeight), mBitmapHeight - 1, belowRow)
-
-            currentPixelPosition = mBitmapWidth * aboveRow + range.StartX
-            currentPixelCheckedPosition = mBitmapWidth * belowRow + range.StartX
 
             For index As Integer = range.StartX To range.EndX
                 currentPixelCheckedPosition = mBitmapWidth * aboveRow + index
@@ -73,7 +69,6 @@ Public Class QueueLinearFloodFiller
     Public Overrides Sub FloodFill(ByVal x As Integer, ByVal y As Integer, ByVal otherLayer As IPixelSource)
         Dim aboveRow As Integer
         Dim belowRow As Integer
-        Dim currentPixelPosition As Integer
         Dim currentPixelCheckedPosition As Integer
 
         mRanges = New FloodFillRangeQueue((mBitmapWidth + mBitmapHeight) / 2 * 5)
@@ -87,9 +82,6 @@ Public Class QueueLinearFloodFiller
 
             aboveRow = If((aboveRow < 0), 0, aboveRow)
             belowRow = If((belowRow >= mBitmapHeight), mBitmapHeight - 1, belowRow)
-
-            currentPixelPosition = mBitmapWidth * aboveRow + range.StartX
-            currentPixelCheckedPosition = mBitmapWidth * belowRow + range.StartX
 
             For index As Integer = range.StartX To range.EndX
                 currentPixelCheckedPosition = mBitmapWidth * aboveRow + index
