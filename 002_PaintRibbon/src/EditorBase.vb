@@ -150,7 +150,7 @@ Public Class EditorBase
             ' Layout must run before Render so the newly added image is arranged.
             Me.UpdateLayout()
             ' At 96 DPI one unit is one pixel, so the bitmap matches the layer size.
-            bmp = New System.Windows.Media.Imaging.RenderTargetBitmap(CInt(Me.Layer.Width), CInt(Me.Layer.Height), 96.0R, 96.0R, System.Windows.Media.PixelFormats.[Default])
+            bmp = New System.Windows.Media.Imaging.RenderTargetBitmap(Me.Layer.Width, Me.Layer.Height, 96.0R, 96.0R, System.Windows.Media.PixelFormats.[Default])
             bmp.Render(Me)
             ' Clearing removes both the preview shapes and the temporary image.
             MyBase.Children.Clear()

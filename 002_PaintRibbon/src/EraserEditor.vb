@@ -21,7 +21,7 @@ Public Class EraserEditor
         mEditing = True
         Cursor = CType(FindResource("CursorEraserMouseDown"), TextBlock).Cursor
 
-        Dim selectedLayer As Layer = CType(UIModel.CurrentDocument.SelectedLayer, Layer)
+        Dim selectedLayer As Layer = UIModel.CurrentDocument.SelectedLayer
         Dim bounds As Int32Rect = New Int32Rect(0, 0, Me.Layer.Width, Me.Layer.Height)
 
         UndoService.PushUndo(selectedLayer, bounds)

@@ -13,7 +13,7 @@ Public Class FillBucketEditor
         ' The fill's extent is not known beforehand, so undo and redraw cover the whole layer.
         Dim bounds As Int32Rect = New Int32Rect(0, 0, Me.Layer.Width, Me.Layer.Height)
 
-        UndoService.PushUndo(CType(UIModel.CurrentDocument.SelectedLayer, Layer), bounds)
+        UndoService.PushUndo(UIModel.CurrentDocument.SelectedLayer, bounds)
 
         Dim a As Integer = UIModel.ForeColor.A
         Dim r As Integer = UIModel.ForeColor.R * a \ 255

@@ -78,11 +78,11 @@ Public Class PaintUtilities
 
     Public Shared Function ConvertFromPixelToCentimet(ByVal pixel As Integer) As Double
         ' 96 pixels at 96 DPI gives 2.54.
-        Return CType(pixel, Double) * 2.54 / GetSystemDPI()
+        Return pixel * 2.54 / GetSystemDPI()
     End Function
 
     Public Shared Function ConvertFromCentimentToPixel(ByVal centimet As Double) As Integer
-        Return CType(centimet / CType(2.54, Double) * GetSystemDPI(), Integer)
+        Return CType(centimet / 2.54 * GetSystemDPI(), Integer)
     End Function
 
     Public Shared Function ConvertFromRGBToPixel(ByVal color As System.Windows.Media.Color) As Integer
