@@ -6,9 +6,9 @@ Public Structure FloodFillRange
     Public EndX As Integer
     Public Y As Integer
 
-    Public Sub New(ByVal sX As Integer, ByVal eX As Integer, ByVal yCor As Integer)
+    Public Sub New(ByVal startX As Integer, ByVal endX As Integer, ByVal y As Integer)
         Me.New()
-        Me.StartX = sX : Me.EndX = eX : Me.Y = yCor
+        Me.StartX = startX : Me.EndX = endX : Me.Y = y
     End Sub
 End Structure
 
