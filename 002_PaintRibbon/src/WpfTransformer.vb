@@ -7,7 +7,6 @@ Public Class WpfTransformer
 #Region "private members"
     Private mImage As System.Windows.Controls.Image
     Private mCanvas As System.Windows.Controls.Canvas
-    Private mRotateTransform As RotateTransform
     Private mScaleTransform As ScaleTransform
 #End Region
 
@@ -16,7 +15,6 @@ Public Class WpfTransformer
     ''' </summary>
     Public Function Rotate(originalDocument As Document, angle As Double) As Document Implements ITransformer.Rotate
         Dim originalList As LayerList = originalDocument.Layers
-        Dim newList = New LayerList
         ' Any angle other than 180 swaps width and height. For example, 90 turns 800×600 into
         ' 600×800.
         Dim canvasWidth As Integer = If(angle = 180, originalDocument.Width, originalDocument.Height)
@@ -27,8 +25,8 @@ Public Class WpfTransformer
         Dim selectedLayerIndex As Integer = originalDocument.Layers.IndexOf(originalDocument.SelectedLayer)
         Dim newDoc = New Document(canvasWidth, canvasHeight)
         newDoc.FileName = originalDocument.FileName
-        For Each x In originalList
-            newDoc.AddLayer(RotateLayer(x, angle))
+        For Each layer In originalList
+            newDoc.AddLayer(RotateLayer(layer, angle))
         Next
 
         newDoc.SelectedLayer = newDoc.Layers(selectedLayerIndex)
@@ -61,12 +59,11 @@ Public Class WpfTransformer
 
     Public Function Flip(originalDocument As Document, orientation As FlipOrientation) As Document Implements ITransformer.Flip
         Dim originalList As LayerList = originalDocument.Layers
-        Dim newList = New LayerList
         Dim selectedLayerIndex As Integer = originalDocument.Layers.IndexOf(originalDocument.SelectedLayer)
         Dim newDoc = New Document(originalDocument.Width, originalDocument.Height)
         newDoc.FileName = originalDocument.FileName
-        For Each x In originalList
-            newDoc.AddLayer(FlipLayer(x, orientation))
+        For Each layer In originalList
+            newDoc.AddLayer(FlipLayer(layer, orientation))
         Next
 
         newDoc.SelectedLayer = newDoc.Layers(selectedLayerIndex)
@@ -102,12 +99,11 @@ Public Class WpfTransformer
 
     Public Function Resize(originalDocument As Document, width As Integer, height As Integer, stretchMode As Stretch) As Document Implements ITransformer.Resize
         Dim originalList As LayerList = originalDocument.Layers
-        Dim newList = New LayerList
         Dim selectedLayerIndex As Integer = originalDocument.Layers.IndexOf(originalDocument.SelectedLayer)
         Dim newDoc = New Document(width, height)
         newDoc.FileName = originalDocument.FileName
-        For Each x In originalList
-            newDoc.AddLayer(ResizeLayer(x, width, height, stretchMode))
+        For Each layer In originalList
+            newDoc.AddLayer(ResizeLayer(layer, width, height, stretchMode))
         Next
 
         newDoc.SelectedLayer = newDoc.Layers(selectedLayerIndex)
@@ -141,13 +137,12 @@ Public Class WpfTransformer
 
     Public Function Crop(originalDocument As Document, rect As System.Windows.Int32Rect) As Document Implements ITransformer.Crop
         Dim originalList As LayerList = originalDocument.Layers
-        Dim newList = New LayerList
         Dim selectedLayerIndex As Integer = originalDocument.Layers.IndexOf(originalDocument.SelectedLayer)
         ' The document takes the requested size, while each layer clamps the rectangle on its own.
         Dim newDoc = New Document(rect.Width, rect.Height)
         newDoc.FileName = originalDocument.FileName
-        For Each x In originalList
-            newDoc.AddLayer(CropLayer(x, rect))
+        For Each layer In originalList
+            newDoc.AddLayer(CropLayer(layer, rect))
         Next
 
         newDoc.SelectedLayer = newDoc.Layers(selectedLayerIndex)
