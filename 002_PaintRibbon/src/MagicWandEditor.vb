@@ -11,7 +11,7 @@ Public Class MagicWandEditor
     Implements ISelectionEditor
 
     Private mVirtualLayer As Layer
-    Private mLayer As Layer
+    Private mLayerCopy As Layer
     Private mReplacementColor As Integer = &HFF000000
     Private mSelector As AreaSelection
     Private mShape As Visual
@@ -26,11 +26,11 @@ Public Class MagicWandEditor
         End If
 
         mVirtualLayer = New Layer(Layer.Width, Layer.Height)
-        mLayer = New Layer(Layer.Width, Layer.Height)
+        mLayerCopy = New Layer(Layer.Width, Layer.Height)
 
         ' The fill runs on a copy, so the visible layer is never changed.
-        Array.Copy(Layer.Data, mLayer.Data, Layer.Data.Length)
-        mLayer.Invalidate()
+        Array.Copy(Layer.Data, mLayerCopy.Data, Layer.Data.Length)
+        mLayerCopy.Invalidate()
 
         Dim pos As Point = e.GetPosition(Me)
         Dim c As Color
@@ -52,7 +52,7 @@ Public Class MagicWandEditor
         ' (10,200,255) gives (245,55,0).
         mReplacementColor = &HFF000000 Or (r << 16) Or (g << 8) Or b
 
-        filler = New QueueLinearFloodFiller(mLayer, target, mReplacementColor)
+        filler = New QueueLinearFloodFiller(mLayerCopy, target, mReplacementColor)
         ' The filled region is written into the virtual layer, which serves as the mask.
         filler.FloodFill(x, y, mVirtualLayer)
 
