@@ -29,8 +29,8 @@ Public Class PaintUtilities
         If bitmapA Is Nothing Or bitmapB Is Nothing Then Return False
         If bitmapA.PixelWidth <> bitmapB.PixelWidth Or bitmapA.PixelHeight <> bitmapB.PixelHeight Then Return False
 
-        Dim alpha1 As Integer, red1 As Integer, green1 As Integer, blue1 As Integer
-        Dim alpha2 As Integer, red2 As Integer, green2 As Integer, blue2 As Integer
+        Dim red1 As Integer, green1 As Integer, blue1 As Integer
+        Dim red2 As Integer, green2 As Integer, blue2 As Integer
         Dim index As Integer
 
         Dim data1(bitmapA.PixelWidth * bitmapB.PixelHeight * 4 - 1) As Integer
@@ -81,8 +81,8 @@ Public Class PaintUtilities
         Return pixel * 2.54 / GetSystemDPI()
     End Function
 
-    Public Shared Function ConvertFromCentimentToPixel(ByVal centimet As Double) As Integer
-        Return CType(centimet / 2.54 * GetSystemDPI(), Integer)
+    Public Shared Function ConvertFromCentimentToPixel(ByVal centimetres As Double) As Integer
+        Return CType(centimetres / 2.54 * GetSystemDPI(), Integer)
     End Function
 
     Public Shared Function ConvertFromRGBToPixel(ByVal color As System.Windows.Media.Color) As Integer
