@@ -54,7 +54,7 @@ Public Class BlackCursorEditor
         ' Read the masked pixels before clearing them; swapping these two steps would lift zeros.
         Dim data As Integer() = Layer.GetSelection(bounds, mask)
 
-        Layer.SetSelection(bounds, 0, mask)
+        Layer.SetSelection(bounds, PaintUtilities.TransparentColorValue, mask)
 
         ' Stride is one row in bytes: w = 100 at 4 bytes per pixel gives 400.
         Dim source As BitmapSource = BitmapSource.Create(w, h, 96, 96, Layer.Format, Nothing, data, w * Layer.BytesPerPixel)

@@ -12,7 +12,7 @@ Public Class EraserEditor
     Private mEditing As Boolean
     Private mLastPoint As Point
 
-    Private mEraserColor As Integer = 0
+    Private mEraserColor As Integer = PaintUtilities.TransparentColorValue
 
     ''' <summary>
     ''' One undo entry covers the whole layer, so a full stroke undoes in one step.
