@@ -15,7 +15,6 @@ Public Class TextEditor
 #Region "Member variables"
     Private mEditing As Boolean
     Private mText As TextBox
-    Private mActualText As TextBlock
 
     Private mX As Double
     Private mY As Double

@@ -12,16 +12,11 @@ Public Class TextEditor2
     Inherits EditorBase
 
 #Region "Member variables"
-    Private mEditing As Boolean
-    Private mText As TextBlock
-
     Private mOrigin As Point
 #End Region
 
     Public Sub New()
         MyBase.New()
-
-        mText = New TextBlock
     End Sub
 
     Protected Overrides Sub OnMouseDown(ByVal e As System.Windows.Input.MouseButtonEventArgs)
