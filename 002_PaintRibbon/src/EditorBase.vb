@@ -84,12 +84,12 @@ Public Class EditorBase
     Protected Overridable Function OnGetBounds(ByVal shape As System.Windows.Media.Visual) As Int32Rect
         ' Empty content yields Int32Rect.Empty; otherwise the bounds are widened to whole pixels,
         ' so a partly covered edge column or row is inside.
-        Dim r1 As Rect = System.Windows.Media.VisualTreeHelper.GetContentBounds(shape)
-        If r1 = System.Windows.Rect.Empty Then
+        Dim contentBounds As Rect = System.Windows.Media.VisualTreeHelper.GetContentBounds(shape)
+        If contentBounds = System.Windows.Rect.Empty Then
             Return Int32Rect.Empty
         End If
-        Dim r2 As New System.Windows.Int32Rect(Math.Floor(r1.X), Math.Floor(r1.Y), Math.Ceiling(r1.Right) - Math.Floor(r1.X), Math.Ceiling(r1.Bottom) - Math.Floor(r1.Y))
-        Return r2
+        Dim pixelBounds As New System.Windows.Int32Rect(Math.Floor(contentBounds.X), Math.Floor(contentBounds.Y), Math.Ceiling(contentBounds.Right) - Math.Floor(contentBounds.X), Math.Ceiling(contentBounds.Bottom) - Math.Floor(contentBounds.Y))
+        Return pixelBounds
     End Function
 
     ''' <summary>
