@@ -44,11 +44,11 @@ Public Class MagnifierEditor
         Dim y As Double = mOrigin.Y / Layer.Height * 100
 
         ' Left doubles and right halves the scale, held between 0.125 and 32.
-        If (e.LeftButton <> 0) And (mDrawingBoard.Scale < 32) Then
+        If (e.LeftButton <> MouseButtonState.Released) And (mDrawingBoard.Scale < 32) Then
             mDrawingBoard.Scale *= 2
         End If
 
-        If (e.RightButton <> 0) And (mDrawingBoard.Scale > 0.125) Then
+        If (e.RightButton <> MouseButtonState.Released) And (mDrawingBoard.Scale > 0.125) Then
             mDrawingBoard.Scale /= 2
         End If
 
