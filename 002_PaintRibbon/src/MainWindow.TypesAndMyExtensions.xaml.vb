@@ -61,9 +61,9 @@ Partial Public Class MainWindow
     Private Delegate Sub DoSetRegistration(Enabled As Boolean)
     Private Delegate Sub DoSetLinkAction(Enabled As Boolean)
     Private Delegate Sub DoUpdateLinkRegistration(ByVal MSG As String)
-    Private Delegate Sub DoUpdateInfolabel(ByVal MSG As String)
+    Private Delegate Sub DoUpdateInfoLabel(ByVal MSG As String)
     Private Delegate Sub DoUpdateTextArea(ByVal MSG As String)
-    Private Delegate Sub DoUpdateUpdateLinkAction(ByVal MSG As String)
+    Private Delegate Sub DoUpdateLinkAction(ByVal MSG As String)
     Private Delegate Sub DoUpdateLinkActionWidth(ByVal Width As Double)
 
 End Class

@@ -17,7 +17,7 @@ Partial Public Class MainWindow
         If lnkAction.Dispatcher.Thread Is Threading.Thread.CurrentThread Then
             lnkAction.Content = MSG
         Else
-            Dim DoAction As New DoUpdateUpdateLinkAction(AddressOf UpdateLinkAction)
+            Dim DoAction As New DoUpdateLinkAction(AddressOf UpdateLinkAction)
             Me.Dispatcher.Invoke(DoAction, New Object() {(MSG)})
         End If
     End Sub

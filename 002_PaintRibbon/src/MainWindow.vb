@@ -108,7 +108,7 @@ Partial Public Class MainWindow
     Private UpdatingInterval As pMod.UpdatesInterval
     Private MinutesElapsed As Long
     Private MinutesToCount As Long
-    Private IsPopulating, IsAutoChecking, RemiderUsed As Boolean
+    Private IsPopulating, IsAutoChecking, ReminderUsed As Boolean
     Private CONF As frmMessage
     Private MeTop, MeLeft As Long
     Private MeSize As Size
@@ -172,7 +172,7 @@ Partial Public Class MainWindow
         ' apply to the checks below.
         Initialize()
         If Not IsRegistered Then
-            If UpdatingInterval = pMod.UpdatesInterval.EveryStartup And RemiderUsed = False Then
+            If UpdatingInterval = pMod.UpdatesInterval.EveryStartup And ReminderUsed = False Then
                 ' Both links stay disabled while the worker runs. Calling RunWorkerAsync on a busy
                 ' BackgroundWorker throws InvalidOperationException.
                 lnkAction.IsEnabled = False

@@ -281,7 +281,7 @@ Partial Public Class MainWindow
         TMRDELAY.Stop()
         TMRDELAY.Enabled = False
 
-        Dim oThread As New System.Threading.Thread(New ThreadStart(AddressOf ShowCustomMesageBox))
+        Dim oThread As New System.Threading.Thread(New ThreadStart(AddressOf ShowCustomMessageBox))
         oThread.SetApartmentState(System.Threading.ApartmentState.STA)
         oThread.Start()
         oThread.Join()
@@ -292,7 +292,7 @@ Partial Public Class MainWindow
                 File.Delete(ResourcesFolder & "\reminder")
             End If
             CONF = Nothing
-            RemiderUsed = True
+            ReminderUsed = True
             mAction = WorkerActions.DownloadUpdates
 
         ElseIf CONF.Result = frmMessage.MessageResult.RemindAndCancel Then
@@ -301,7 +301,7 @@ Partial Public Class MainWindow
             End If
 
         ElseIf CONF.Result = frmMessage.MessageResult.Cancel Then
-            RemiderUsed = False
+            ReminderUsed = False
             File.Delete(ResourcesFolder & "\reminder")
 
         End If
@@ -559,7 +559,7 @@ Partial Public Class MainWindow
 
                     If IsAutoChecking AndAlso UpdatingInterval < 4 Then
                         'get dialog box result
-                        Dim oThread As New System.Threading.Thread(New ThreadStart(AddressOf ShowCustomMesageBox))
+                        Dim oThread As New System.Threading.Thread(New ThreadStart(AddressOf ShowCustomMessageBox))
                         oThread.SetApartmentState(System.Threading.ApartmentState.STA)
                         oThread.Start()
                         oThread.Join()
@@ -570,7 +570,7 @@ Partial Public Class MainWindow
                                 System.IO.File.Delete(ResourcesFolder & "\reminder")
                             End If
                             CONF = Nothing
-                            RemiderUsed = True
+                            ReminderUsed = True
                             mAction = WorkerActions.DownloadUpdates
 
                         ElseIf CONF.Result = frmMessage.MessageResult.RemindAndCancel Then
@@ -579,7 +579,7 @@ Partial Public Class MainWindow
                             End If
 
                         ElseIf CONF.Result = frmMessage.MessageResult.Cancel Then
-                            RemiderUsed = False
+                            ReminderUsed = False
                             System.IO.File.Delete(ResourcesFolder & "\reminder")
 
                         End If
@@ -608,7 +608,7 @@ Partial Public Class MainWindow
         IsAutoChecking = False
     End Sub
 
-    Private Sub ShowCustomMesageBox()
+    Private Sub ShowCustomMessageBox()
 
         CustomeMessageBoxLoaded = True
         CONF = New frmMessage
@@ -629,7 +629,7 @@ Partial Public Class MainWindow
             lblInfo2.Content = MSG
         Else
 
-            Dim d = New DoUpdateInfolabel(AddressOf UpdateInfoLabel)
+            Dim d = New DoUpdateInfoLabel(AddressOf UpdateInfoLabel)
             Dispatcher.Invoke(d, New Object() {MSG})
 
         End If
