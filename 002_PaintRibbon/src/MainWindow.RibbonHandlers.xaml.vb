@@ -316,8 +316,8 @@ Partial Public Class MainWindow
         Sleep(Delay)
         ' Sends a Print Screen key-down and then a key-up (flag 2), so the system puts a screen
         ' capture on the clipboard.
-        keyboardevent(VK_Snapshot, 0, 0, 0)
-        keyboardevent(VK_Snapshot, 0, 2, 0)
+        keyboardevent(VK_Snapshot, 0, KeyEventF_Keydown, 0)
+        keyboardevent(VK_Snapshot, 0, KeyEventF_Keyup, 0)
         Me.Show()
         UIModel.ShowColorWindow = showColorWindow
         UIModel.ShowLayerWindow = showLayerWindow

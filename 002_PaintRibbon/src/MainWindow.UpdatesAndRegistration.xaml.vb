@@ -529,7 +529,7 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub TMRUPD_Elapsed(ByVal sender As Object, ByVal e As System.Timers.ElapsedEventArgs) Handles TMRUPD.Elapsed
-        If UpdatingInterval < 4 And UpdatingInterval > 0 Then
+        If UpdatingInterval < UpdatesInterval.Never And UpdatingInterval > UpdatesInterval.EveryStartup Then
             If MinutesElapsed > 0 Then
                 MinutesElapsed -= 1
             Else
@@ -608,7 +608,7 @@ Partial Public Class MainWindow
             dsUPD.WriteXml(UpdatesFile, XmlWriteMode.WriteSchema)
             UpdatingInterval = UpdDR("Interval")
             MinutesToCount = UpdDR("MinutesToCount")
-            TMRUPD.Enabled = Not IsRegistered AndAlso UpdatingInterval > 0 AndAlso UpdatingInterval < 4
+            TMRUPD.Enabled = Not IsRegistered AndAlso UpdatingInterval > UpdatesInterval.EveryStartup AndAlso UpdatingInterval < UpdatesInterval.Never
 
         Catch ex As Exception
             ErrMSG = ex.Message

@@ -217,7 +217,7 @@ Partial Public Class MainWindow
                     ' Interval values 1 to 3 keep their elapsed-minute count. Every other value,
                     ' including 0, stores zero for both counters. For example, interval 2 with
                     ' MinutesElapsed 90 stores 90, while interval 4 stores 0 and 0.
-                    If UpdatingInterval > 0 And UpdatingInterval < 4 Then
+                    If UpdatingInterval > UpdatesInterval.EveryStartup And UpdatingInterval < UpdatesInterval.Never Then
                         ' In this branch MinutesToCount keeps whatever value is already stored in
                         ' the row.
                         DR("MinutesElapsed") = MinutesElapsed
@@ -227,7 +227,7 @@ Partial Public Class MainWindow
                     End If
                     dsUPD.WriteXml(UpdatesFile, XmlWriteMode.WriteSchema)
                 Else
-                    If UpdatingInterval > 0 And UpdatingInterval < 4 Then
+                    If UpdatingInterval > UpdatesInterval.EveryStartup And UpdatingInterval < UpdatesInterval.Never Then
                         ' An empty table gets a single row built from the in-memory values.
                         DR = DT.NewRow
                         DR("Interval") = UpdatingInterval
@@ -249,7 +249,7 @@ Partial Public Class MainWindow
                 dsUPD = New dsUpdates
                 DT = dsUPD.Tables("tblUpdates")
                 DR = DT.NewRow
-                If UpdatingInterval > 0 And UpdatingInterval < 4 Then
+                If UpdatingInterval > UpdatesInterval.EveryStartup And UpdatingInterval < UpdatesInterval.Never Then
                     DR("Interval") = UpdatingInterval
                     DR("MinutesElapsed") = MinutesElapsed
                     DR("MinutesToCount") = MinutesToCount

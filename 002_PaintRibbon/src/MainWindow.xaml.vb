@@ -232,7 +232,7 @@ Partial Public Class MainWindow
         End If
 
         If ErrMSG.Length > 0 Then
-            MsgBox(ErrMSG, 48, "Error")
+            MsgBox(ErrMSG, MsgBoxStyle.Exclamation, "Error")
         Else
 
 
@@ -240,7 +240,7 @@ Partial Public Class MainWindow
 
                 If (IsRegistered = True) Then
 
-                    If (UpdatingInterval < 4 And UpdatingInterval > 0) Then
+                    If (UpdatingInterval < UpdatesInterval.Never And UpdatingInterval > UpdatesInterval.EveryStartup) Then
                         If (File.Exists(clsTools.ResourcesFolder & "\reminder")) Then
                             If (File.Exists(clsTools.ResourcesFolder & "\downloads.xsd")) Then
                                 If Not CustomeMessageBoxLoaded Then 'Show the remind message
@@ -262,7 +262,7 @@ Partial Public Class MainWindow
             End Try
 
             If ErrMSG.Length > 0 Then
-                MsgBox(ErrMSG, 48, "Error")
+                MsgBox(ErrMSG, MsgBoxStyle.Exclamation, "Error")
             End If
 
         End If
@@ -557,7 +557,7 @@ Partial Public Class MainWindow
                     End If
                     mAction = WorkerActions.UpdatesChecked
 
-                    If IsAutoChecking AndAlso UpdatingInterval < 4 Then
+                    If IsAutoChecking AndAlso UpdatingInterval < UpdatesInterval.Never Then
                         'get dialog box result
                         Dim oThread As New System.Threading.Thread(New ThreadStart(AddressOf ShowCustomMessageBox))
                         oThread.SetApartmentState(System.Threading.ApartmentState.STA)
