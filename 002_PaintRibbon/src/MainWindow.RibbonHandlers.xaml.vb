@@ -28,7 +28,6 @@ Partial Public Class MainWindow
     Private UpdatesFile As String = ""
     Private LicKey() As Byte = {&H5A, &H1C, &H93, &HE7, &H2F, &H64, &HB8, &HD1}
     Private IV() As Byte = {&H7E, &H21, &HC4, &H58, &H9B, &HD, &HF3, &H36}
-    Private ran As New Random
 
     Public Sub New()
         InitializeComponent()
@@ -181,12 +180,6 @@ Partial Public Class MainWindow
     Private Sub Cut()
         If UIModel.CurrentSelector Is Nothing Then Return
         Dim selection As New Int32Rect(CType(UIModel.CurrentSelector.X, Integer), CType(UIModel.CurrentSelector.Y, Integer), CType(UIModel.CurrentSelector.Width, Integer), CType(UIModel.CurrentSelector.Height, Integer))
-        Dim pixels(selection.Width * selection.Height * 4 - 1) As Integer
-        For row As Integer = 0 To selection.Height - 1
-            For col As Integer = 0 To selection.Width - 1
-                pixels(row * selection.Width + col) = 0
-            Next
-        Next
         ' The fill value 0, read as premultiplied BGRA, is fully transparent, so the masked area
         ' of the selected layer is cleared rather than painted.
         UIModel.CurrentDocument.SelectedLayer.SetBounds(selection, 0, UIModel.CurrentSelector.GetSelectionMask())
@@ -210,14 +203,12 @@ Partial Public Class MainWindow
         Dim canvasHeight, canvasWidth As Integer
         Dim clipboardImage As BitmapSource
         Dim imageHeight, imageWidth As Integer
-        Dim clipboardBitmap As System.Drawing.Bitmap
         If pasteToNewLayer Then
             Dim newLayer As New Layer(UIModel.CurrentDocument.Width, UIModel.CurrentDocument.Height)
             UIModel.CurrentDocument.AddLayer(newLayer)
             UIModel.CurrentDocument.SelectedLayer = newLayer
         End If
         Dim currentLayer As Layer = UIModel.CurrentDocument.SelectedLayer
-        clipboardBitmap = CType(System.Windows.Forms.Clipboard.GetImage(), System.Drawing.Bitmap)
         clipboardImage = ClipboardService.GetImage()
         imageWidth = CInt(clipboardImage.Width)
         imageHeight = CInt(clipboardImage.Height)

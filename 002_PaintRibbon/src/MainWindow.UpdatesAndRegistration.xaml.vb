@@ -101,12 +101,9 @@ Partial Public Class MainWindow
                         Do
                             Dim read As Integer
                             Dim fbuffer(4095) As Byte
-                            Dim retval As Short
 
                             read = updpacres.GetResponseStream.Read(fbuffer, 0, 4096)
                             Total += read
-                            'Determine Progress percentage
-                            retval = If(UpdFSize > 0, CShort((Total * 100) / (UpdFSize)), 0)
 
                             If read = 0 Then Exit Do
                             stream.Write(fbuffer, 0, read)
