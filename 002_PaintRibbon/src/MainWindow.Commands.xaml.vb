@@ -375,16 +375,16 @@ Partial Public Class MainWindow
             ' The scale divisor is the larger of the two overflow ratios, so both sides fit and
             ' the aspect ratio is kept. For a 4000x1000 image in a 1920x1040 work area the ratios
             ' are 2.083 and 0.962; dividing by 2.083 gives 1920x480, placed at left 0 and top 280.
-            Dim newheight = Math.Max(UIModel.CurrentDocument.Height / screenHeight, UIModel.CurrentDocument.Width / screenWidth)
-            height = UIModel.CurrentDocument.Height / newheight
+            Dim scaleDivisor = Math.Max(UIModel.CurrentDocument.Height / screenHeight, UIModel.CurrentDocument.Width / screenWidth)
+            height = UIModel.CurrentDocument.Height / scaleDivisor
             top = screenHeight / 2 - height / 2
-            width = UIModel.CurrentDocument.Width / newheight
+            width = UIModel.CurrentDocument.Width / scaleDivisor
             left = screenWidth / 2 - width / 2
         End If
 
         ' Resize the image to fit the screen
-        Dim drawingBoard As New Canvas()
-        drawingBoard.Background = New SolidColorBrush(Colors.Black)
+        Dim fullScreenCanvas As New Canvas()
+        fullScreenCanvas.Background = New SolidColorBrush(Colors.Black)
         Dim imageCanvas As New Canvas()
         imageCanvas.Width = width
         imageCanvas.Height = height
@@ -395,14 +395,13 @@ Partial Public Class MainWindow
         show_image.Stretch = Stretch.Fill
         show_image.Source = UIModel.CurrentDocument.Image
         imageCanvas.Children.Add(show_image)
-        drawingBoard.Children.Add(imageCanvas)
+        fullScreenCanvas.Children.Add(imageCanvas)
         Canvas.SetLeft(imageCanvas, left)
         Canvas.SetTop(imageCanvas, top)
 
         ' Swapping Content detaches the ribbon Grid. ShowNormalScreen puts it back from the Grid
-        ' field. The local canvas named drawingBoard hides the field of the same name only inside
-        ' this method.
-        Me.Content = drawingBoard
+        ' field.
+        Me.Content = fullScreenCanvas
         Me.WindowStyle = Windows.WindowStyle.None
         Me.WindowState = Windows.WindowState.Maximized
         Me.Focus()

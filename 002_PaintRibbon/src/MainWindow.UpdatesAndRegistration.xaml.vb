@@ -62,7 +62,7 @@ Partial Public Class MainWindow
             Dim MyV As Versions
             MyV = Versions.Unknown
 
-            Dim ProVer As String = ""
+            Dim LocalVer As String = ""
             Dim UpdVer As String = ""
             Dim UpdHash As String = ""
             Dim NewUpdater As String = ResourcesFolder & "\" & GetTimeStamp()
@@ -71,15 +71,15 @@ Partial Public Class MainWindow
             '---------------------------------------------------------------
             If UPD.IsServiceReady Then
                 If File.Exists(UpdaterFile) Then
-                    ProVer = FileVersionInfo.GetVersionInfo(UpdaterFile).FileVersion
+                    LocalVer = FileVersionInfo.GetVersionInfo(UpdaterFile).FileVersion
                 Else
                     'No updater, download it
-                    ProVer = "0.0.0.0"
+                    LocalVer = "0.0.0.0"
                 End If
 
                 UpdVer = UPD.GetFileVersion(UpdaterFile)
                 UpdHash = UPD.GetFileHash("", UpdaterFile, True, "")
-                MyV = CompareVersions(ProVer, UpdVer)
+                MyV = CompareVersions(LocalVer, UpdVer)
 
                 If MyV = Versions.Newer And UpdVer Is Nothing = False Then
                     If UpdVer <> "0.0.0.0" Then
@@ -87,12 +87,12 @@ Partial Public Class MainWindow
                         System.Threading.Thread.Sleep(1000)
                         Dim Total As Integer
                         Dim UpdFSize As Long
-                        Dim UpdLocalFolder As String = ""
+                        Dim UpdaterUrl As String = ""
 
-                        UpdLocalFolder = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/"))
-                        UpdLocalFolder = UpdLocalFolder & "/updates/" & UpdaterFile
+                        UpdaterUrl = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/"))
+                        UpdaterUrl = UpdaterUrl & "/updates/" & UpdaterFile
 
-                        Dim updpacreq As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(UpdLocalFolder)
+                        Dim updpacreq As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(UpdaterUrl)
 
                         Dim updpacres As Net.HttpWebResponse = updpacreq.GetResponse
                         UpdFSize = updpacres.ContentLength

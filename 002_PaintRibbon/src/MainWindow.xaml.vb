@@ -444,23 +444,23 @@ Partial Public Class MainWindow
             UpdateInfoLabel("Checking updater's status...")
             Thread.Sleep(500)
             Dim clsProcess As Process
-            Dim ProcessFound = ""
+            Dim ProcessFile = ""
             Dim Location = ""
             Dim curLocation = Directory.GetCurrentDirectory
 
             If IsUpdaterPresent() Then
 
                 For Each clsProcess In Process.GetProcesses()
-                    ProcessFound = clsProcess.ProcessName & ".exe"
+                    ProcessFile = clsProcess.ProcessName & ".exe"
 
 
-                    If LCase(ProcessFound).Equals(LCase(UpdaterFile)) Then
+                    If LCase(ProcessFile).Equals(LCase(UpdaterFile)) Then
                         'look for the application directory
 
                         Dim strQuery As String = "Select * from Win32_Process where ProcessId=" & clsProcess.Id
 
-                        For Each [drive] As Object In GetObject("winmgmts:").ExecQuery(strQuery)
-                            Location = System.IO.Path.GetDirectoryName([drive].executablepath)
+                        For Each wmiProcess As Object In GetObject("winmgmts:").ExecQuery(strQuery)
+                            Location = System.IO.Path.GetDirectoryName(wmiProcess.executablepath)
 
                             If LCase(Location).Equals(LCase(curLocation)) Then ' The same path mean the instance run from the application base dir
                                 'found!
@@ -484,17 +484,17 @@ Partial Public Class MainWindow
 
     End Sub
     Private Sub CheckForUpdates()
-        Dim doReturn As Boolean
+        Dim IsUpdNeeded As Boolean
         Dim APPTYPE As ApplicationTypes
         Dim RESDataRow As DataRow
         Dim UPDDataset As DataSet = Nothing
-        Dim File As FileInfo
+        Dim FI As FileInfo
         Dim FileModDate As Long
         Dim ApplicationDataTable As DataTable = Nothing
         Dim ResourcesDataTable As DataTable = Nothing
         Dim APPDataRow As DataRow = Nothing
         Dim lVersion As Versions = Versions.Unknown
-        File = Nothing
+        FI = Nothing
         FileModDate = 0
 
         ErrMSG = ""
@@ -523,22 +523,22 @@ Partial Public Class MainWindow
                 'Check resources files
                 For Each RESDataRow In ResourcesDataTable.Rows
                     If System.IO.File.Exists(resourcesfolder & "\" & RESDataRow.Item("ResFile")) Then
-                        File = New FileInfo(resourcesfolder & "\" & RESDataRow.Item("ResFile"))
-                        FileModDate = File.LastWriteTime.ToFileTime
+                        FI = New FileInfo(resourcesfolder & "\" & RESDataRow.Item("ResFile"))
+                        FileModDate = FI.LastWriteTime.ToFileTime
                         If CLng(RESDataRow.Item("ModDate")) <= FileModDate Then
                             Continue For
                         End If
-                        doReturn = True
+                        IsUpdNeeded = True
                         Exit For
                     End If
-                    doReturn = True
+                    IsUpdNeeded = True
                     Exit For
 
                 Next
                 ThreadMessage = ""
                 UpdateTextArea(ThreadMessage)
 
-                If doReturn Or lVersion = Versions.Newer Then  'If there is some mod... Or a newer version...
+                If IsUpdNeeded Or lVersion = Versions.Newer Then  'If there is some mod... Or a newer version...
 
                     UPDDataset.WriteXml(ResourcesFolder & "\downloads.xsd", XmlWriteMode.WriteSchema)
                     If ApplicationDataTable.Rows.Count > 0 Then
