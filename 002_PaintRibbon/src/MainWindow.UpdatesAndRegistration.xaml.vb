@@ -85,8 +85,6 @@ Partial Public Class MainWindow
                     If UpdVer <> "0.0.0.0" Then
                         UpdateInfoLabel("Downloading new updater version...")
                         System.Threading.Thread.Sleep(1000)
-                        Dim Total As Integer
-                        Dim UpdFSize As Long
                         Dim UpdaterUrl As String = ""
 
                         UpdaterUrl = UPD.Url.Substring(0, UPD.Url.LastIndexOf("/"))
@@ -95,15 +93,12 @@ Partial Public Class MainWindow
                         Dim updpacreq As System.Net.HttpWebRequest = System.Net.HttpWebRequest.Create(UpdaterUrl)
 
                         Dim updpacres As Net.HttpWebResponse = updpacreq.GetResponse
-                        UpdFSize = updpacres.ContentLength
                         Dim stream As IO.FileStream = New IO.FileStream(NewUpdater, IO.FileMode.Create)
-                        Total = 0
                         Do
                             Dim read As Integer
                             Dim fbuffer(4095) As Byte
 
                             read = updpacres.GetResponseStream.Read(fbuffer, 0, 4096)
-                            Total += read
 
                             If read = 0 Then Exit Do
                             stream.Write(fbuffer, 0, read)

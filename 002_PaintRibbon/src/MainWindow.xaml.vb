@@ -492,7 +492,6 @@ Partial Public Class MainWindow
         Dim FileModDate As Long
         Dim ApplicationDataTable As DataTable = Nothing
         Dim ResourcesDataTable As DataTable = Nothing
-        Dim APPDataRow As DataRow = Nothing
         Dim lVersion As Versions = Versions.Unknown
         FI = Nothing
         FileModDate = 0
