@@ -91,7 +91,6 @@ Partial Public Class MainWindow
     Private WithEvents TMRDELAY As System.Timers.Timer
     Private mAction As WorkerActions
     Private mRegAction As RegisterActions
-    Private IsServiceReady As Boolean
     Private HasPermissions As Boolean
     Private UpdatesFound As Boolean
     Private UpdaterProcess As Process
@@ -114,7 +113,6 @@ Partial Public Class MainWindow
     Private MeSize As Size
     Private mLayerWindow As LayerWindow
     Private mColorWindow As ColorSelectorWindow
-    Private mEditor As EditorBase
     Private mIsInFullscreenMode As Boolean
     ''' <summary>
     ''' The tool windows' shown flags and the window state before full screen, put back after it.

@@ -65,7 +65,6 @@ Partial Public Class MainWindow
 
             IsRegistered = False
             HasPermissions = True
-            IsServiceReady = False
             CheckUpdaterIsAlive = False
 
             lnkRegister.IsEnabled = False
