@@ -380,27 +380,27 @@ Partial Public Class MainWindow
                     '-----------------------------------------------------------------------------------
                     Dim UpdDS As DataSet = Nothing
                     Dim UpdDT As DataTable = Nothing
-                    Dim ResDS As DataTable = Nothing
+                    Dim ResDT As DataTable = Nothing
                     Dim UpdDR As DataRow = Nothing
                     Dim DecVer As clsTools.Versions = clsTools.Versions.Unknown
                     Dim IsUpdNeeded As Boolean = False
                     Dim FI As FileInfo = Nothing
-                    Dim SecsUp As Long = 0
+                    Dim FileModDate As Long = 0
 
                     UpdDS = UPD.CheckForUpdates(My.Application.Info.ProductName, PaintRibbon.UPD.ApplicationTypes.Pro, True, PSW)
 
                     If UpdDS Is Nothing = False Then
                         UpdDT = UpdDS.Tables("tblApp")
-                        ResDS = UpdDS.Tables("tblRes")
+                        ResDT = UpdDS.Tables("tblRes")
                         DecVer = CompareVersions(My.Application.Info.Version.ToString(), UpdDT.Rows(0).Item("Version"))
                         '----------------------------------------------------------
                         'Get first Resource that Needs Update and quit Loop
                         '----------------------------------------------------------
-                        For Each UpdDR In ResDS.Rows
+                        For Each UpdDR In ResDT.Rows
                             If File.Exists(ResourcesFolder & "\" & UpdDR("ResFile")) Then
                                 FI = New FileInfo(ResourcesFolder & "\" & UpdDR("ResFile"))
-                                SecsUp = FI.LastWriteTime.ToFileTime
-                                If CLng(UpdDR("ModDate")) > SecsUp Then
+                                FileModDate = FI.LastWriteTime.ToFileTime
+                                If CLng(UpdDR("ModDate")) > FileModDate Then
                                     IsUpdNeeded = True
                                     Exit For
                                 End If
