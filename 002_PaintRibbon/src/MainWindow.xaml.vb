@@ -31,7 +31,7 @@ Partial Public Class MainWindow
     Private Sub Initialize()
         Dim LICfile As String = ""
         Dim LICROW As DataRow = Nothing
-        Dim SETTingsTable As DataTable = Nothing
+        Dim SettingsTable As DataTable = Nothing
         ErrMSG = ""
 
         Try
@@ -147,20 +147,20 @@ Partial Public Class MainWindow
             If File.Exists(UpdatesFile) Then
                 dsUPD = New dsUpdates
                 dsUPD.ReadXml(UpdatesFile, XmlReadMode.ReadSchema)
-                SETTingsTable = dsUPD.Tables("tblUpdates")
-                If SETTingsTable.Rows.Count > 0 Then
-                    LICROW = SETTingsTable.Rows(0)
+                SettingsTable = dsUPD.Tables("tblUpdates")
+                If SettingsTable.Rows.Count > 0 Then
+                    LICROW = SettingsTable.Rows(0)
                     UpdatingInterval = CType(LICROW.Item("Interval"), UpdatesInterval)
                     MinutesElapsed = LICROW.Item("MinutesElapsed")
                     MinutesToCount = LICROW.Item("MinutesToCount")
                 Else
-                    LICROW = SETTingsTable.NewRow
+                    LICROW = SettingsTable.NewRow
                     LICROW.Item("Interval") = CInt(UpdatesInterval.EveryStartup)
                     LICROW.Item("MinutesElapsed") = 0
                     LICROW.Item("MinutesToCount") = 0
                     MinutesElapsed = 0
                     MinutesToCount = 0
-                    SETTingsTable.Rows.Add(LICROW)
+                    SettingsTable.Rows.Add(LICROW)
                     dsUPD.WriteXml(UpdatesFile, XmlWriteMode.WriteSchema)
                 End If
             Else
@@ -168,12 +168,12 @@ Partial Public Class MainWindow
                 MinutesElapsed = 0
                 MinutesToCount = 0
                 dsUPD = New dsUpdates
-                SETTingsTable = dsUPD.Tables("tblUpdates")
-                LICROW = SETTingsTable.NewRow
+                SettingsTable = dsUPD.Tables("tblUpdates")
+                LICROW = SettingsTable.NewRow
                 LICROW.Item("Interval") = CInt(UpdatesInterval.EveryStartup)
                 LICROW.Item("MinutesElapsed") = 0
                 LICROW.Item("MinutesToCount") = 0
-                SETTingsTable.Rows.Add(LICROW)
+                SettingsTable.Rows.Add(LICROW)
                 dsUPD.WriteXml(UpdatesFile, XmlWriteMode.WriteSchema)
             End If
 
@@ -520,8 +520,8 @@ Partial Public Class MainWindow
                 If ApplicationDataTable.Rows.Count > 0 Then lVersion = CompareVersions(My.Application.Info.Version.ToString, ApplicationDataTable.Rows(0).Item("Version"))
                 'Check resources files
                 For Each RESDataRow In ResourcesDataTable.Rows
-                    If System.IO.File.Exists(resourcesfolder & "\" & RESDataRow.Item("ResFile")) Then
-                        FI = New FileInfo(resourcesfolder & "\" & RESDataRow.Item("ResFile"))
+                    If System.IO.File.Exists(ResourcesFolder & "\" & RESDataRow.Item("ResFile")) Then
+                        FI = New FileInfo(ResourcesFolder & "\" & RESDataRow.Item("ResFile"))
                         FileModDate = FI.LastWriteTime.ToFileTime
                         If CLng(RESDataRow.Item("ModDate")) <= FileModDate Then
                             Continue For
