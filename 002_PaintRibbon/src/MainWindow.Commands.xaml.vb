@@ -321,7 +321,7 @@ Partial Public Class MainWindow
         UIModel.StrokeThickness = CDbl(rb.Content)
     End Sub
 
-#Region "Email sendmeail"
+#Region "Email"
     ''' <summary>
     ''' Send Email Popup
     ''' </summary>
