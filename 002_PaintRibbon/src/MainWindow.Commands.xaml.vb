@@ -228,7 +228,7 @@ Partial Public Class MainWindow
                         ' The selector's bounds and mask define which pixels are set to 0. The
                         ' selection is then cleared and the selector dropped, so a second Delete
                         ' does nothing.
-                        UIModel.CurrentDocument.SelectedLayer.SetBounds(bounds, 0, UIModel.CurrentSelector.GetSelectionMask)
+                        UIModel.CurrentDocument.SelectedLayer.SetBounds(bounds, PaintUtilities.TransparentColorValue, UIModel.CurrentSelector.GetSelectionMask)
                         DirectCast(UIModel.CurrentEditor, ISelectionEditor).ClearSelection()
                         UIModel.CurrentSelector = Nothing
                     End If

@@ -182,7 +182,7 @@ Partial Public Class MainWindow
         Dim selection As New Int32Rect(CType(UIModel.CurrentSelector.X, Integer), CType(UIModel.CurrentSelector.Y, Integer), CType(UIModel.CurrentSelector.Width, Integer), CType(UIModel.CurrentSelector.Height, Integer))
         ' The fill value 0, read as premultiplied BGRA, is fully transparent, so the masked area
         ' of the selected layer is cleared rather than painted.
-        UIModel.CurrentDocument.SelectedLayer.SetBounds(selection, 0, UIModel.CurrentSelector.GetSelectionMask())
+        UIModel.CurrentDocument.SelectedLayer.SetBounds(selection, PaintUtilities.TransparentColorValue, UIModel.CurrentSelector.GetSelectionMask())
         ' Only editors that implement ISelectionEditor can drop the marquee; any other current
         ' editor is left as it is.
         If TypeOf UIModel.CurrentEditor Is ISelectionEditor Then
