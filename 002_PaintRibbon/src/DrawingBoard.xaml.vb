@@ -154,13 +154,13 @@ Partial Public Class DrawingBoard
             Return
         End If
 
-        Dim e2aprovar As Boolean = True
+        Dim changeApproved As Boolean = True
 
         If (Not oldEditor Is Nothing) Then
-            e2aprovar = oldEditor.NotifyEditorChanging(newEditor)
+            changeApproved = oldEditor.NotifyEditorChanging(newEditor)
         End If
 
-        If e2aprovar Then
+        If changeApproved Then
             ' The editor is sized to the document so its coordinates are document pixels.
             newEditor.Width = UIModel.CurrentDocument.Width
             newEditor.Height = UIModel.CurrentDocument.Height
