@@ -13,7 +13,7 @@ Partial Public Class DrawingBoard
 
     Private mScrollBarWidthDeltaChange As Double
     Private mScrollBarHeightDeltaChange As Double
-    Private mScrollBarHeight As Boolean = True
+    Private mScrollVertically As Boolean = True
     Private mAngle As Double = 0
     Public Shared ReadOnly ScaleProperty As DependencyProperty = DependencyProperty.Register("Scale", GetType(Double), GetType(DrawingBoard), New PropertyMetadata(CType(1, Double), AddressOf ScalePropertyChanged))
 
@@ -107,11 +107,11 @@ Partial Public Class DrawingBoard
     End Sub
 
     Private Sub scrollBarHeight_GotMouseCapture(ByVal sender As Object, ByVal e As MouseEventArgs) Handles scrollBarHeight.GotMouseCapture
-        mScrollBarHeight = True
+        mScrollVertically = True
     End Sub
 
     Private Sub scrollBarWidth_GotMouseCapture(ByVal sender As Object, ByVal e As MouseEventArgs) Handles scrollBarWidth.GotMouseCapture
-        mScrollBarHeight = False
+        mScrollVertically = False
     End Sub
 
     Public Sub Document_SelectedLayerChanged(ByVal sender As Object, ByVal e As EventArgs)
@@ -373,7 +373,7 @@ Partial Public Class DrawingBoard
         Else
             ' The bar that last captured the mouse decides which axis the wheel scrolls. Vertical
             ' is the starting axis.
-            If mScrollBarHeight Then
+            If mScrollVertically Then
                 ScrollToVerticalOffset(delta)
             Else
                 ScrollToHorizontalOffSet(delta)
