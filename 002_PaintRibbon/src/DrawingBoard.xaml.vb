@@ -11,8 +11,6 @@ Imports System.Collections.Generic
 Partial Public Class DrawingBoard
     Inherits UserControl
 
-    Private mScrollBarWidthDeltaChange As Double
-    Private mScrollBarHeightDeltaChange As Double
     Private mScrollVertically As Boolean = True
     Private mAngle As Double = 0
     Public Shared ReadOnly ScaleProperty As DependencyProperty = DependencyProperty.Register("Scale", GetType(Double), GetType(DrawingBoard), New PropertyMetadata(CType(1, Double), AddressOf ScalePropertyChanged))
@@ -410,7 +408,6 @@ Partial Public Class DrawingBoard
             scrollBarWidth.SmallChange = Math.Round(scrollBarWidth.Maximum / 100)
             'The large step is equal to the empty space in the bar
             scrollBarWidth.LargeChange = Math.Round(scrollBarWidth.Maximum / 10)
-            mScrollBarWidthDeltaChange = scrollBarWidth.SmallChange
             scrollBarWidth.ViewportSize = ActualWidth / Scale
 
             scrollBarWidth.Visibility = Visibility.Visible
@@ -426,7 +423,6 @@ Partial Public Class DrawingBoard
             scrollBarHeight.SmallChange = Math.Round(scrollBarHeight.Maximum / 100)
             'The large step is equal to the empty space in the bar
             scrollBarHeight.LargeChange = Math.Round(scrollBarHeight.Maximum / 10)
-            mScrollBarHeightDeltaChange = scrollBarHeight.SmallChange
             scrollBarHeight.ViewportSize = ActualHeight / Scale
 
             scrollBarHeight.Visibility = Visibility.Visible
