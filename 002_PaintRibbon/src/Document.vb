@@ -10,8 +10,6 @@ Imports System.Windows.Controls
 Public Class Document
     Implements INotifyPropertyChanged
 
-    Private mTransformer As ITransformer = New WpfTransformer
-    Private mBitmapSerializer As IBitmapSerializer = New WpfBitmapSerializer(New BinaryCustomSerializer)
     Private mLayers As New LayerList
     Private mWidth As Integer
     Private mHeight As Integer
