@@ -44,34 +44,34 @@ Public Class BinaryCustomSerializer
         While binaryReader.ReadInt32 = SOL
             Dim name As String
             Dim visible As Boolean
-            Dim dataLength As Integer
+            Dim imageLength As Integer
             Dim data() As Integer
             Dim imageStream As IO.MemoryStream
             Dim pngDecoder As SWMI.PngBitmapDecoder
             Dim layer As Layer
-            Dim dataLen As Int32
+            Dim dataLength As Int32
 
             name = binaryReader.ReadString
             visible = binaryReader.ReadBoolean
-            dataLen = binaryReader.ReadInt32
+            dataLength = binaryReader.ReadInt32
 
             ' Must lie between width * height and four times that. Save writes Data.Length,
             ' which is width * height * 4, so 10 x 10 accepts 100 to 400.
-            If dataLen < CLng(width) * height OrElse dataLen > CLng(width) * height * 4 Then
+            If dataLength < CLng(width) * height OrElse dataLength > CLng(width) * height * 4 Then
                 Throw New IO.InvalidDataException("The file contains an invalid layer data length.")
             End If
 
-            ReDim data((dataLen) - 1)
+            ReDim data(dataLength - 1)
 
-            dataLength = binaryReader.ReadInt32
+            imageLength = binaryReader.ReadInt32
 
             ' The length may not exceed the bytes left in the stream, so a bad value cannot
             ' make ReadBytes return short or allocate a huge buffer.
-            If dataLength < 0 OrElse dataLength > binaryReader.BaseStream.Length - binaryReader.BaseStream.Position Then
+            If imageLength < 0 OrElse imageLength > binaryReader.BaseStream.Length - binaryReader.BaseStream.Position Then
                 Throw New IO.InvalidDataException("The file contains an invalid layer image length.")
             End If
 
-            imageStream = New IO.MemoryStream(binaryReader.ReadBytes(dataLength))
+            imageStream = New IO.MemoryStream(binaryReader.ReadBytes(imageLength))
 
             imageStream.Seek(0, IO.SeekOrigin.Begin)
 
