@@ -93,10 +93,9 @@ Public Class UIModel
         Set(ByVal value As Document)
             ' The old value is read before SetValue so both can be passed to listeners.
             Dim oldDocument As Document = CType(Instance.GetValue(CurrentDocumentProperty), Document)
-            Dim newDocument As Document = value
             Instance.SetValue(CurrentDocumentProperty, value)
             ' Fires on every assignment, even when the same document is set again.
-            Instance.RaiseDocumentChanged(oldDocument, newDocument)
+            Instance.RaiseDocumentChanged(oldDocument, value)
         End Set
     End Property
 
