@@ -522,13 +522,13 @@ Public Class UIModel
         Dim dataLength As Integer = width * height * 4
 
         Dim data(dataLength - 1) As Integer
-        Dim index1 As Integer
+        Dim dataIndex As Integer
         For yMask As Integer = y To y + height - 1
             For xMask As Integer = x To x + width - 1
                 index = yMask * currentLayer.Width + xMask
-                index1 = (yMask - y) * width + (xMask - x)
+                dataIndex = (yMask - y) * width + (xMask - x)
 
-                data(index1) = maskData(index)
+                data(dataIndex) = maskData(index)
             Next
         Next
 
