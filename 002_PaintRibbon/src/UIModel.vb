@@ -345,7 +345,7 @@ Public Class UIModel
         ' Fill stretches the layer to exactly the target size and ignores aspect ratio.
         imageObj.Stretch = System.Windows.Media.Stretch.Fill
 
-        ' Attach the image source from the "originalImage" variable
+        ' Attach the image source from the "originalLayer" parameter
         imageObj.Source = originalLayer.Image
 
         ' Creating a temporary canvas to render the original image onto it.
