@@ -54,7 +54,7 @@ Friend Module VistaSecurity
 
         Try
             ' If the prompt is declined, Start throws and this process keeps running.
-            Dim p As System.Diagnostics.Process = System.Diagnostics.Process.Start(startInfo)
+            System.Diagnostics.Process.Start(startInfo)
         Catch ex As Exception
             Windows.MessageBox.Show(ex.ToString)
             Return
