@@ -13,7 +13,7 @@ Class frmMessage
     ''' <summary>
     ''' Stays Cancel when the window is closed without pressing a button.
     ''' </summary>
-    Dim RSLT As MessageResult = MessageResult.Cancel
+    Dim mResult As MessageResult = MessageResult.Cancel
 
     Public Sub New()
         InitializeComponent()
@@ -23,14 +23,14 @@ Class frmMessage
 
     Public ReadOnly Property Result As MessageResult
         Get
-            Return RSLT
+            Return mResult
         End Get
     End Property
 
 #Region " Forms "
 
     Private Sub btnDownload_Click(sender As Object, e As RoutedEventArgs) Handles btnDownload.Click
-        RSLT = MessageResult.DownloadNow
+        mResult = MessageResult.DownloadNow
         My.Settings.BackstageShowUpdates = True
         Me.Close()
     End Sub
@@ -39,9 +39,9 @@ Class frmMessage
 
         ' A Nothing IsChecked counts as false, giving Cancel.
         If chkRemind.IsChecked Then
-            RSLT = MessageResult.RemindAndCancel
+            mResult = MessageResult.RemindAndCancel
         Else
-            RSLT = MessageResult.Cancel
+            mResult = MessageResult.Cancel
         End If
 
         Me.Close()
