@@ -60,9 +60,9 @@ Public Class WpfBitmapSerializer
         Dim c = New Canvas()
 
         ' Canvas children are drawn in order, so the last layer in the list ends up on top.
-        For Each imageSource As IPixelSource In document.Layers
+        For Each pixelSource As IPixelSource In document.Layers
             Dim sourceImage = New System.Windows.Controls.Image()
-            sourceImage.Source = imageSource.Image
+            sourceImage.Source = pixelSource.Image
             c.Children.Add(sourceImage)
         Next
 
