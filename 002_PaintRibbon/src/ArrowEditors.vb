@@ -4,10 +4,10 @@ Imports System.Windows, System.Windows.Controls, System.Windows.Shapes, System.W
 ''' Draws a straight arrow from the press point to the release point, then flattens it into the
 ''' layer.
 ''' </summary>
-Public Class Arrow1Editor
+Public Class LineArrowEditor
     Inherits LineEditorBase
     Private mEditing As Boolean
-    Private mShape As Arrow1
+    Private mShape As LineArrowShape
     Private mOrigin As Point
     ''' <summary>
     ''' Bounds are the whole layer rather than the arrow's own extent.
@@ -20,7 +20,7 @@ Public Class Arrow1Editor
         mEditing = True
         MyBase.Cursor = CType(FindResource("CursorPaintMouseDown"), TextBlock).Cursor
         mOrigin = e.GetPosition(Me)
-        mShape = New Arrow1()
+        mShape = New LineArrowShape()
         OnDecorateVisual(mShape, (e.LeftButton = MouseButtonState.Pressed))
 
         ' An arrow is a line, so any fill set from the brush mode is removed.
@@ -80,7 +80,7 @@ End Class
 ''' Draws a block arrow as a seven-point polygon laid out along +X from the press point, then
 ''' rotated toward the pointer.
 ''' </summary>
-Public Class Arrow2Editor
+Public Class BlockArrowEditor
     Inherits EditorBase
     Private mEditing As Boolean
     Private mAlpha As Double

@@ -454,12 +454,12 @@ Partial Public Class MainWindow
         UIModel.CurrentEditor = New StarEditor
     End Sub
 
-    Private Sub Arrow1_Checked(ByVal sender As Object, ByVal e As System.EventArgs) Handles Arrow1.Checked
-        UIModel.CurrentEditor = New Arrow1Editor
+    Private Sub LineArrow_Checked(ByVal sender As Object, ByVal e As System.EventArgs) Handles LineArrow.Checked
+        UIModel.CurrentEditor = New LineArrowEditor
     End Sub
 
-    Private Sub Arrow2_Checked(ByVal sender As Object, ByVal e As System.EventArgs) Handles Arrow2.Checked
-        UIModel.CurrentEditor = New Arrow2Editor
+    Private Sub BlockArrow_Checked(ByVal sender As Object, ByVal e As System.EventArgs) Handles BlockArrow.Checked
+        UIModel.CurrentEditor = New BlockArrowEditor
     End Sub
 
     Private Sub Undo_Click(ByVal sender As System.Object, ByVal e As System.Windows.RoutedEventArgs) Handles Undo.Click

@@ -6,7 +6,7 @@ Imports System.Windows.Shapes
 ''' A line from (X1, Y1) to (X2, Y2) with an open arrowhead, two strokes, at each end that Ends
 ''' names. Only the stroke draws it; a zero-length line has no direction and shows no head.
 ''' </summary>
-Public Class Arrow1
+Public Class LineArrowShape
     Inherits Shape
 
     Public Shared ReadOnly X1Property As DependencyProperty = RegisterCoordinate("X1")
@@ -17,7 +17,7 @@ Public Class Arrow1
     Public Property Ends As ArrowEnds = ArrowEnds.End
 
     Private Shared Function RegisterCoordinate(ByVal name As String) As DependencyProperty
-        Return DependencyProperty.Register(name, GetType(Double), GetType(Arrow1), New FrameworkPropertyMetadata(0.0, FrameworkPropertyMetadataOptions.AffectsMeasure Or FrameworkPropertyMetadataOptions.AffectsRender))
+        Return DependencyProperty.Register(name, GetType(Double), GetType(LineArrowShape), New FrameworkPropertyMetadata(0.0, FrameworkPropertyMetadataOptions.AffectsMeasure Or FrameworkPropertyMetadataOptions.AffectsRender))
     End Function
 
     Public Property X1 As Double
