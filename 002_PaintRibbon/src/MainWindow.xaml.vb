@@ -242,7 +242,7 @@ Partial Public Class MainWindow
                     If (UpdatingInterval < UpdatesInterval.Never And UpdatingInterval > UpdatesInterval.EveryStartup) Then
                         If (File.Exists(clsTools.ResourcesFolder & "\reminder")) Then
                             If (File.Exists(clsTools.ResourcesFolder & "\downloads.xsd")) Then
-                                If Not CustomeMessageBoxLoaded Then 'Show the remind message
+                                If Not CustomMessageBoxLoaded Then 'Show the remind message
                                     DelaySeconds = 3
                                     TMRDELAY.Enabled = True
                                     TMRDELAY.Start()
@@ -608,7 +608,7 @@ Partial Public Class MainWindow
 
     Private Sub ShowCustomMessageBox()
 
-        CustomeMessageBoxLoaded = True
+        CustomMessageBoxLoaded = True
         CONF = New frmMessage
         CONF.WindowStartupLocation = System.Windows.WindowStartupLocation.CenterScreen
         CONF.Topmost = True

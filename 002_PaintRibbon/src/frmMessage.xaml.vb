@@ -51,7 +51,7 @@ Class frmMessage
     Private Sub frmMessage_Closing(sender As Object, e As System.ComponentModel.CancelEventArgs) Handles Me.Closing
         ' Closing fires on every way the window closes, including the title-bar button, so the
         ' shared flag is always cleared.
-        CustomeMessageBoxLoaded = False
+        CustomMessageBoxLoaded = False
     End Sub
 
 #End Region

@@ -18,5 +18,5 @@ Friend Module pMod
     Public fManualReg As frmManualReg
     Public dsUPD As dsUpdates
     Public dsLIC As lic
-    Public CustomeMessageBoxLoaded As Boolean
+    Public CustomMessageBoxLoaded As Boolean
 End Module
