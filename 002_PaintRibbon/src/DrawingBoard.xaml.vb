@@ -340,7 +340,7 @@ Partial Public Class DrawingBoard
 
     End Sub
 
-    Public Sub ScrollToHorizontalOffSet(ByVal delta As Double)
+    Public Sub ScrollToHorizontalOffset(ByVal delta As Double)
         If scrollBarWidth.Visibility = Visibility.Visible Then
             If delta > 0 Then
                 If scrollBarWidth.Value - delta < 0 Then
@@ -374,7 +374,7 @@ Partial Public Class DrawingBoard
             If mScrollVertically Then
                 ScrollToVerticalOffset(delta)
             Else
-                ScrollToHorizontalOffSet(delta)
+                ScrollToHorizontalOffset(delta)
             End If
         End If
     End Sub

@@ -148,11 +148,11 @@ Partial Public Class MainWindow
     End Sub
 
     Private Sub btnDebug_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        Me.drawingBoard.ScrollToHorizontalOffSet(120)
+        Me.drawingBoard.ScrollToHorizontalOffset(120)
     End Sub
 
     Private Sub btnDebug2_Click(ByVal sender As Object, ByVal e As System.Windows.RoutedEventArgs)
-        Me.drawingBoard.ScrollToHorizontalOffSet(-120)
+        Me.drawingBoard.ScrollToHorizontalOffset(-120)
     End Sub
 
     Private Sub SelectAll()

@@ -32,13 +32,13 @@ Public Class NewWindow
 
     Private Function FromPixels(ByVal pixel As Integer) As Double
         If mUnit Is rbInches Then Return Math.Round(PaintUtilities.ConvertFromPixelToInch(pixel), 2)
-        If mUnit Is rbCentimetres Then Return Math.Round(PaintUtilities.ConvertFromPixelToCentimet(pixel), 2)
+        If mUnit Is rbCentimetres Then Return Math.Round(PaintUtilities.ConvertFromPixelToCentimetres(pixel), 2)
         Return pixel
     End Function
 
     Private Function ToPixels(ByVal value As Double) As Integer
         If mUnit Is rbInches Then Return PaintUtilities.ConvertFromInchToPixel(value)
-        If mUnit Is rbCentimetres Then Return PaintUtilities.ConvertFromCentimentToPixel(value)
+        If mUnit Is rbCentimetres Then Return PaintUtilities.ConvertFromCentimetresToPixel(value)
         Return CInt(value)
     End Function
 

@@ -76,12 +76,12 @@ Public Class PaintUtilities
         Return CType(inch * GetSystemDPI(), Integer)
     End Function
 
-    Public Shared Function ConvertFromPixelToCentimet(ByVal pixel As Integer) As Double
+    Public Shared Function ConvertFromPixelToCentimetres(ByVal pixel As Integer) As Double
         ' 96 pixels at 96 DPI gives 2.54.
         Return pixel * 2.54 / GetSystemDPI()
     End Function
 
-    Public Shared Function ConvertFromCentimentToPixel(ByVal centimetres As Double) As Integer
+    Public Shared Function ConvertFromCentimetresToPixel(ByVal centimetres As Double) As Integer
         Return CType(centimetres / 2.54 * GetSystemDPI(), Integer)
     End Function
 

@@ -31,7 +31,7 @@ Public Class PanEditor
             Dim x As Double = position.X - mOrigin.X
             Dim y As Double = position.Y - mOrigin.Y
 
-            mDrawingBoard.ScrollToHorizontalOffSet(x)
+            mDrawingBoard.ScrollToHorizontalOffset(x)
             mDrawingBoard.ScrollToVerticalOffset(y)
         End If
     End Sub
