@@ -17,9 +17,6 @@ Imports System.Printing
 Partial Public Class MainWindow
     Inherits Fluent.RibbonWindow
 
-    ''' <summary>
-    ''' Nothing in the shown code fills these fields.
-    ''' </summary>
     Private Structure Hardware
         Dim DriveSN As String
         Dim DriveType As String
